@@ -44,7 +44,7 @@ Partial Public Class GRArticle
         End Get
     End Property
 
-    Private Property ISAFObjectImpl_Item(ByVal pIndex As String) As Object Implements ISAFObject.Item
+    Private Property ISAFObjectImpl_Item(ByVal pIndex As String) As Object Implements ISAFObject.Field
         Get
             Return mData.Field(pIndex)
         End Get
@@ -53,12 +53,12 @@ Partial Public Class GRArticle
                 mData.Field(pIndex) = value
               Else
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    mData.let_Attributes(ISAFObjectAttributeEnum.ISAFObject_LinkAttributes, True)
+                    mData.Attributes(ISAFObjectAttributeEnum.ISAFObject_LinkAttributes) = True
                     Dim ind As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim S As ISAFObject = mData.Field(Left(pIndex, ind - 1))
                     S.Field(Mid(pIndex, ind + 1)) = value
                   Else
-                    mData.let_Field(pIndex, value)
+                    mData.Field(pIndex) = value
                 End If
             End If
         End Set
@@ -1029,14 +1029,14 @@ End Function
         Dim result As Boolean
 
         mData.Field("TS") = Now()
-        mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
+        mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
 
         If mData.Field("ExportCode") = "" Then
             mData.Field("ExportCode") = GetDXCode(mData, "")
         End If
         Dim fields As String = CheckUniqueFields(mData)
         If fields <> "" Then
-            ISAFObject_CancelUpdate()
+            ISAFObjectImpl_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.ISAFObject_Updated) = False
             mData.Attributes(ISAFObjectAttributeEnum.ISAFObject_ValidationError) = fields
             Return False
@@ -1458,7 +1458,7 @@ End Function
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Attributes(index) = Value
             Else
-                mData.let_Attributes(index, Value)
+                mData.Attributes(index) = Value
             End If
         End Set
     End Property

@@ -245,7 +245,7 @@ Public Class GRArticlePriceCat
 		mData.Field("TS") = Now
 		' Clears the bit with value 256 and keeps every other bit. For example, 261 becomes 261
 		' And 5 = 5, and 5 stays 5 because 5 And 261 = 5.
-		mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
+		mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
 
 		' The duplicate check runs after DXCode is filled, so a generated DXCode is checked too.
 		rs = CheckUniqueFields(mData)
@@ -332,7 +332,7 @@ Public Class GRArticlePriceCat
 		End Get
 		Set(ByVal value As Object)
 			' Object references other than strings are assigned by reference. Strings and plain
-			' values go through let_Field.
+			' values go through Field as values.
 			If IsReference(value) AndAlso Not TypeOf value Is String Then
 				mData.Field(pIndex) = value
 			Else
@@ -340,12 +340,12 @@ Public Class GRArticlePriceCat
 				' dot. For example, "GRPRICELIST.NAME" sets NAME on the GRPRICELIST object, and
 				' any further dots are passed down to it.
 				If InStr(1, pIndex, ".") > 0 Then
-					mData.let_Attributes(ISAFObjectAttributeEnum.SAF_OA_SUBOBJECTMODIFY, True)
+					mData.Attributes(ISAFObjectAttributeEnum.SAF_OA_SUBOBJECTMODIFY) = True
 					Dim nPos As Integer = InStr(1, pIndex, ".")
 					Dim obj As ISAFObject = mData.Field(Left(pIndex, nPos - 1))
 					obj.Field(Mid(pIndex, nPos + 1)) = value
 				Else
-					mData.let_Field(pIndex, value)
+					mData.Field(pIndex) = value
 				End If
 			End If
 		End Set
@@ -439,11 +439,11 @@ Public Class GRArticlePriceCat
 		End Get
 		Set(ByVal value As Object)
 			' Same split as the Field setter: non-string references are assigned by reference, and
-			' values go through let_Attributes.
+			' values are set as values.
 			If IsReference(value) AndAlso Not TypeOf value Is String Then
 				mData.Attributes(index) = value
 			Else
-				mData.let_Attributes(index, value)
+				mData.Attributes(index) = value
 			End If
 		End Set
 	End Property

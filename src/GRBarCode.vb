@@ -254,7 +254,7 @@ Public Class GRBarCode
 		' This clears only bit &H100 and keeps the other bits. For example, &H105 Xor &H100 =
 		' &H005, and &H105 And &H005 = &H005. If the bit is already clear, &H005 And &H105 =
 		' &H005.
-		mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor &H100))
+		mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor &H100)
 
 		' Uniqueness is checked before anything is written. On failure the pending edits,
 		' including TS and SYS_FLAGS, are cancelled, and the error is left on the inner object.
@@ -331,7 +331,7 @@ Public Class GRBarCode
 		End Get
 	End Property
 
-	Default Private Property ISAFObject_Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
+	Private Property ISAFObject_Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
 		Get
 			Return mData.Field(pIndex)
 		End Get
@@ -342,12 +342,12 @@ Public Class GRBarCode
 			If IsReference(value) AndAlso Not TypeOf (value) Is String Then
 				mData.Field(pIndex) = value
 			ElseIf InStr(1, pIndex, ".", vbBinaryCompare) > 0 Then
-				mData.let_Attributes(ISAFObjectAttributeEnum.xETActiveField, True)
+				mData.Attributes(ISAFObjectAttributeEnum.xETActiveField) = True
 				Dim ipos As Integer = InStr(1, pIndex, ".", vbBinaryCompare)
 				Dim ofield As ISAFObject = mData.Field(Left(pIndex, ipos - 1))
 				ofield.Field(Mid(pIndex, ipos + 1)) = value
 			Else
-				mData.let_Field(pIndex, value)
+				mData.Field(pIndex) = value
 			End If
 		End Set
 	End Property
@@ -457,11 +457,11 @@ Public Class GRBarCode
 			End Select
 		End Get
 		Set(ByVal value As Object)
-			' Reference values use Set semantics, and everything else uses let_Attributes.
+			' Reference values use Set semantics, and everything else is set as a value.
 			If IsReference(value) AndAlso Not TypeOf (value) Is String Then
 				mData.Attributes(index) = value
 			Else
-				mData.let_Attributes(index, value)
+				mData.Attributes(index) = value
 			End If
 		End Set
 	End Property

@@ -405,7 +405,7 @@ Public Class GRCPriceList
         mData.Field("TS") = Now
         ' x And (x Xor 256) clears bit 256 and keeps all other bits. For example, 257 becomes 1
         ' and 1 stays 1.
-        mData.LetField("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
+        mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
 
         ' A non-empty result names the field that would break uniqueness. The edit is cancelled,
         ' which also drops the TS and DXCode changes made above, and that text becomes the error
@@ -495,8 +495,8 @@ Public Class GRCPriceList
             Return mData.Field(pIndex)
         End Get
         Set(ByVal Value As Object)
-            ' Object references other than strings are assigned with Field. Plain values use
-            ' LetField.
+            ' Object references other than strings are assigned with Field. Plain values are
+            ' set through Field too.
             If IsReference(Value) AndAlso Not TypeOf (Value) Is String Then
                 mData.Field(pIndex) = Value
             Else
@@ -504,12 +504,12 @@ Public Class GRCPriceList
                 ' field "A". Only the first dot splits the name, so later dots pass to the
                 ' sub-object.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    mData.LetAttributes(ISAFObjectAttributeEnum.POINTER) = True
+                    mData.Attributes(ISAFObjectAttributeEnum.POINTER) = True
                     Dim i As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim tr As ISAFObject = mData.Field(Left$(pIndex, i - 1))
                     tr.Field(Mid$(pIndex, i + 1)) = Value
                 Else
-                    mData.LetField(pIndex) = Value
+                    mData.Field(pIndex) = Value
                 End If
             End If
         End Set
@@ -616,7 +616,7 @@ Public Class GRCPriceList
             If IsReference(Value) AndAlso Not TypeOf (Value) Is String Then
                 mData.Attributes(index) = Value
             Else
-                mData.LetAttributes(index) = Value
+                mData.Attributes(index) = Value
             End If
         End Set
     End Property

@@ -309,7 +309,7 @@ Public Class GRDepartment
         If mData.Field("DXCode") = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData)
         Else
-            If CBool(mSAFConnect.GetUserOption(SAFTypeLibNET.SAFLanguageEnum.SAFLangCurrent, SAFType, "UpdateRegisterXML", 0, False)) Then
+            If CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False)) Then
                 mData.Field("DXCode") = mData.Field("Code")
             End If
         End If
@@ -318,7 +318,7 @@ Public Class GRDepartment
         mData.Field("TS") = System.DateTime.Now 'get the system timestamp
 
         ' Clears only bit &H100 and keeps the others; for example, &H105 becomes &H005.
-        mData.let_Field("SYS_FLAGS", mData.Field("SYS_FLAGS") And Not &H100)
+        mData.Field("SYS_FLAGS") = mData.Field("SYS_FLAGS") And Not &H100
 
         If mData.Field("ExportCode") = "" Then
             mData.Field("ExportCode") = SAFServFunctions.GetDXCode(mData)
@@ -407,7 +407,7 @@ Public Class GRDepartment
         End Get
         Set(ByVal Value As Object)
             ' Object references, other than strings, are assigned by reference. Strings and values
-            ' go through let_Field.
+            ' are set as values.
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Field(pIndex) = Value
             Else
@@ -415,11 +415,11 @@ Public Class GRDepartment
                 ' only, so "A.B.C" passes "B.C" on.
                 If InStr(1, pIndex, ".") > 0 Then
                     ' This attribute is switched on before the nested assignment.
-                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFExtendedProperty) = True
+                    mData.Attributes(ISAFObjectAttributeEnum.SAFExtendedProperty) = True
                     Dim aux As Integer = InStr(1, pIndex, ".")
                     CType(mData.Field(Left(pIndex, aux - 1)), ISAFObject).Field(Mid(pIndex, aux + 1)) = Value
                 Else
-                    mData.let_Field(pIndex) = Value
+                    mData.Field(pIndex) = Value
                 End If
             End If
         End Set
@@ -568,7 +568,7 @@ Public Class GRDepartment
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Attributes(index) = Value
             Else
-                mData.let_Attributes(index) = Value
+                mData.Attributes(index) = Value
             End If
         End Set
     End Property

@@ -300,7 +300,7 @@ Public Class GRDepartmentCat
         'Update the Revision
         mData.field("TS") = Now
         'remove the FLG_COMPLETE
-        mData.let_Field("SYS_FLAGS", CInt(mData.field("SYS_FLAGS")) And (CInt(mData.field("SYS_FLAGS")) Xor 256))
+        mData.Field("SYS_FLAGS") = CInt(mData.field("SYS_FLAGS")) And (CInt(mData.field("SYS_FLAGS")) Xor 256)
 
         Dim s As String = ServFunctions.SAFServFunctions.CheckUniqueFields(mData)
         If s <> "" Then
@@ -381,7 +381,7 @@ Public Class GRDepartmentCat
     ''' <summary>
     ''' Object values other than strings are passed as references. A dotted name such as
     ''' "Link.Field" is split at the first dot, so "A.B.C" sets field "B.C" on sub-object A, with
-    ''' sysOBJGetDOC turned on first. Plain values go through let_Field.
+    ''' sysOBJGetDOC turned on first. Plain values are set as values.
     ''' </summary>
     Private Property ISAFObject_Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
     Get
@@ -391,7 +391,7 @@ Public Class GRDepartmentCat
         If IsReference(Value) AndAlso Not (TypeOf Value Is String) Then
             mData.Field(pIndex) = Value
         ElseIf InStr(1, pIndex, ".") > 0 Then
-            mData.let_Attributes(ISAFObjectAttributeEnum.sysOBJGetDOC, True)
+            mData.Attributes(ISAFObjectAttributeEnum.sysOBJGetDOC) = True
 
             Dim p As Integer
             Dim pObject As ISAFObject
@@ -400,7 +400,7 @@ Public Class GRDepartmentCat
             pObject = mData.Field(Left(pIndex, p - 1))
             pObject.Field(Mid(pIndex, p + 1)) = Value
         Else
-            mData.let_Field(pIndex, Value)
+            mData.Field(pIndex) = Value
         End If
     End Set
     End Property
@@ -516,12 +516,12 @@ Public Class GRDepartmentCat
     End Get
 
     Set(ByVal Value As Object)
-        ' Strings and plain values go through let_Attributes, and other object references are
+        ' Strings and plain values are set as values, and other object references are
         ' assigned directly, the same split as for Field.
         If IsReference(Value) AndAlso Not (TypeOf Value Is String) Then
             mData.Attributes(index) = Value
         Else
-            mData.let_Attributes(index, Value)
+            mData.Attributes(index) = Value
         End If
     End Set
     End Property

@@ -476,7 +476,7 @@ Partial Public Class GRPriceList
         ' left in SAFErrorDescription for the caller, and False is returned without writing.
         strMsg = SAFServFunctions.CheckUniqueFields(mData)
         If strMsg <> "" Then
-            ISAFObject_CancelUpdate()
+            CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.SAFForceRequery) = False
             mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription) = strMsg
             Return False

@@ -302,7 +302,7 @@ Public Class GRProjectCat
         mData.Field("TS") = Now
         ' x And (x Xor 256) clears only bit 256 and keeps the rest. For example, 260 becomes 260
         ' And 4 = 4, and 4 stays 4 And 260 = 4.
-        mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
+        mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
         ' A non-empty string means a unique field clashes. The edit is then cancelled and the
         ' record is marked clean, so the caller gets False and no half-saved row.
         Dim strError As String = SAFServFunctions.CheckUniqueFields(mData)
@@ -413,13 +413,13 @@ Public Class GRProjectCat
             ISAFObject_Field = mData.Field(pIndex)
         End Get
         Set(value As Object)
-            ' Objects other than strings are assigned as references. Plain values go through
-            ' let_Field.
+            ' Objects other than strings are assigned as references. Plain values are set
+            ' as values.
             If IsReference(value) AndAlso Not TypeOf value Is String Then
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                 'Assignement done with the "dot" syntax (in VBScript)
-                mData.let_Attributes(ISAFObjectAttributeEnum.ATT_PROCESSING, True)
+                mData.Attributes(ISAFObjectAttributeEnum.ATT_PROCESSING) = True
                 ' Only the first dot splits the path. For example, "FIRST.Name" sets Name on the
                 ' object held in FIRST, and the processing flag is raised on this record first.
                 Dim i As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
@@ -427,7 +427,7 @@ Public Class GRProjectCat
                 rsub = mData.Field(Left(pIndex, i - 1))
                 rsub.Field(Mid(pIndex, i + 1)) = value
             Else
-                mData.let_Field(pIndex, value)
+                mData.Field(pIndex) = value
             End If
         End Set
     End Property
@@ -563,7 +563,7 @@ Public Class GRProjectCat
             If IsReference(value) AndAlso Not TypeOf value Is String Then
                 mData.Attributes(index) = Value
             Else
-                mData.let_Attributes(index, Value)
+                mData.Attributes(index) = Value
             End If
         End Set
     End Property

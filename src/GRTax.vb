@@ -410,7 +410,7 @@ Public Class GRTax
         mData.Field("TS") = Now()
         ' Clears only the 256 bit and keeps the rest. For example, 257 And (257 Xor 256) = 257 And
         ' 1 = 1, while 3 And (3 Xor 256) = 3 And 259 = 3.
-        mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
+        mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
 
         If CStr(mData.Field("ExportCode")) = "" Then
             ' zadáme kód pro export a importovani zpet do SAFu
@@ -508,11 +508,11 @@ Public Class GRTax
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                 ' Set before the nested write goes through the linked object, not this record's
                 ' own fields.
-                mData.let_Attributes(ISAFObjectAttributeEnum.sbiAttributeNoIndex, True)
+                mData.Attributes(ISAFObjectAttributeEnum.sbiAttributeNoIndex) = True
                 Dim pos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 CType(mData.Field(Left(pIndex, pos - 1)), ISAFObject).Field(Mid(pIndex, pos + 1)) = Value
             Else
-                mData.let_Field(pIndex, Value)
+                mData.Field(pIndex) = Value
             End If
         End Set
     End Property
@@ -698,12 +698,12 @@ Public Class GRTax
             End Select
         End Get
         Set(ByVal Value As Object)
-            ' References are passed on by reference and plain values through let_Attributes,
+            ' References are passed on by reference and plain values as values,
             ' following the same rule as the Field setter.
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Attributes(index) = Value
             Else
-                mData.let_Attributes(index, Value)
+                mData.Attributes(index) = Value
             End If
         End Set
     End Property

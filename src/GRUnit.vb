@@ -353,7 +353,7 @@ Public Class GRUnit
         ' Clears only the 256 bit and keeps every other flag. With 300 (256+44): 300 Xor 256 = 44,
         ' and 300 And 44 = 44. With 44: 44 Xor 256 = 300, and 44 And 300 = 44, so the value is
         ' unchanged.
-        mData.LetField("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
+        mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
 
         'PREEVENT
         ReturnMessage = ServFunctions.SAFServFunctions.CheckUniqueFields(mData)
@@ -441,8 +441,8 @@ Public Class GRUnit
             Return mData.Field(pIndex)
         End Get
         Set(ByVal value As Object)
-            ' Non-string objects are passed through Field. Strings and value types go through
-            ' LetField, because COM treats strings as values and not as object references.
+            ' Non-string objects are passed through Field. Strings and value types are
+            ' set as values, because COM treats strings as values and not as object references.
             If IsReference(value) AndAlso TypeOf value IsNot String Then
                 mData.Field(pIndex) = value
             Else
@@ -451,12 +451,12 @@ Public Class GRUnit
                 ' names a linked object field here, and the rest is set on that object as it
                 ' stands.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    mData.LetAttributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrHasHierarchy) = True
+                    mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrHasHierarchy) = True
                     Dim posc As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim link As SAFTypeLibNET.ISAFObject = mData.Field(Left(pIndex, posc - 1))
                     link.Field(Mid(pIndex, posc + 1)) = value
                 Else
-                    mData.LetField(pIndex) = value
+                    mData.Field(pIndex) = value
                 End If
 
             End If
@@ -594,11 +594,11 @@ Public Class GRUnit
         End Get
         Set(ByVal Value As Object)
             ' Same split as the Field setter: non-string objects through Attributes, strings and
-            ' value types through LetAttributes.
+            ' value types as values.
             If IsReference(Value) AndAlso TypeOf Value IsNot String Then
                 mData.Attributes(index) = Value
             Else
-                mData.LetAttributes(index) = Value
+                mData.Attributes(index) = Value
             End If
         End Set
     End Property

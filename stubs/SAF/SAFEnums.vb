@@ -1,0 +1,465 @@
+' Stand-in of the host framework: the enums of its type library, with every member name that src/
+' uses. Where behaviour depends on a value, all the names of one thing share one value.
+
+Namespace SAFTypeLibNET
+
+    Public Enum ISAFObjectAttributeEnum
+        ' index list (params)
+        saIndexes = 55
+        ISAFObject_ClusteredIndex = 55
+        saAttributesClusteredIndex = 55
+        SAF_OA_INDEXINFO = 55
+        xOAClusteredFields = 55
+        INDEXES = 55
+        SAFPhysicalDesign = 55
+        sysOBJClustered = 55
+        SAFStrucParams = 55
+        SYS_GETINSERTDEFAULTS = 55
+        sbiAttributeClusteredIndex = 55
+        SAFAttrAggregateGUID = 55
+        ISAFObjectAttributeDefaultIndexes = 55
+        ' dependents: rows {object, column, check-flag}
+        saLinkedBOs = 39
+        ISAFObject_RefComponents = 39
+        saAttributesForeignKey = 39
+        SAF_OA_BINDINGMEMBERS = 39
+        xOAChildLinks = 39
+        DEPENDENCIES = 39
+        SAFDependencies = 39
+        sysOBJHasRelationships = 39
+        SAFDependents = 39
+        SYS_READONLYMEMBERS = 39
+        sbiAttributeDepends = 39
+        SAFAttrProtectionCategories = 39
+        ISAFObjectAttributeReferences = 39
+        ' error description
+        saErrorDescription = 1
+        ISAFObject_ValidationError = 1
+        saAttributesErrorMessage = 1
+        SAF_OA_ErrorDescription = 1
+        xETErrorDescription = 1
+        ERROR_DESCRIPTION = 1
+        SAFLastError = 1
+        sysOBJDescription = 1
+        SAFErrorDescription = 1
+        SYS_VALIDATION = 1
+        ATT_ERRORDESCRIPTION = 1
+        sbiAttributeError = 1
+        SAFAttrDescription = 1
+        ISAFObjectAttributeErrorDescription = 1
+        ' first constant (False)
+        saDoBeginTrans = 2
+        ISAFObject_UpdateUsesExecute = 2
+        saAttributesIsCloned = 2
+        SAF_OA_REFLECT = 2
+        xOATriggersLock = 2
+        IS_READ_ONLY = 2
+        SAFIsLocked = 2
+        sysOBJREADONLY = 2
+        SAFSubSet = 2
+        SYS_HASUNIQUEINDEX = 2
+        ATT_LOCKED = 2
+        sbiAttributeHasHistory = 2
+        SAFAttrAutoDelete = 2
+        ISAFObjectAttributeisBinary = 2
+        ' second constant
+        saIsTemplate = 3
+        ISAFObject_IsExportable = 3
+        saAttributesIsSecurityClass = 3
+        SAF_OA_PERSISTENT = 3
+        xOARelationshipsTransactions = 3
+        LOCK_ACTIONS = 3
+        SAFHasLOB = 3
+        sysOBJGetDCO = 3
+        SAFFreeLinkCreate = 3
+        SYS_QUERYLEVEL = 3
+        ATT_CONTEXTMENU = 3
+        sbiAttributeReadOnly = 3
+        SAFAttrCanAddNew = 3
+        ISAFObjectAttributeNotPurgeable = 3
+        ' class number
+        saDOBroadcast = 4
+        ISAFObject_TXType = 4
+        saAttributesComponent = 4
+        SAF_OA_SERVERPREFIX = 4
+        xOAPERights = 4
+        NAME_RES_ID = 4
+        SAFOperationsEnabled = 4
+        sysOBJClusteredFlags = 4
+        SAFMasterSet = 4
+        SYS_LOCKTYPE = 4
+        ATT_OBJECTCLASS = 4
+        sbiAttributeClassSecurityLevel = 4
+        SAFAttrFieldIndex = 4
+        ISAFObjectAttributeAutoDeffered = 4
+        ' buffered update (set False on a rejected save)
+        saBufferUpdate = 5
+        ISAFObject_Updated = 5
+        saAttributesErrorHandled = 5
+        SAF_OA_MODIFY = 5
+        xETSuccessfulOperation = 5
+        SERVER_ERROR = 5
+        SAFForceUpdate = 5
+        sysOBJSPECIALUPDATE = 5
+        SAFForceRequery = 5
+        ATT_RECORDISDIRTY = 5
+        sbiAttributeDeferred = 5
+        SAFAttrIsDirty = 5
+        ISAFObjectAttributeInitialised = 5
+        ' update linked objects too (set True before a dotted Field set)
+        saQueryUpdate = 6
+        ISAFObject_LinkAttributes = 6
+        saAttributesFieldDot = 6
+        SAF_OA_SUBOBJECTMODIFY = 6
+        xETActiveField = 6
+        POINTER = 6
+        SAFExtendedProperty = 6
+        sysOBJGetDOC = 6
+        SAFSuppressEvents = 6
+        SYS_MEMBERSCAN = 6
+        ATT_PROCESSING = 6
+        sbiAttributeNoIndex = 6
+        SAFAttrHasHierarchy = 6
+        ISAFObjectAttributeParams = 6
+        ' current row is new
+        SAFAttrIsNewRecord = 7
+    End Enum
+
+    Public Enum SAFDataType
+        ' text
+        SAFChar = 1
+        SAFCHARACTER = 1
+        SAF_STRING = 1
+        SDT_TEXT = 1
+        saDTString = 1
+        saString = 1
+        sbiText = 1
+        sysIDFTYPESTR = 1
+        xSDTVarchar = 1
+        sbiLongText = 1
+        SAFDataType_String = 1
+        SAFDataType_Memo = 1
+        ' whole number
+        saDTInteger = 2
+        saDTLongInteger = 2
+        SAFBIGINT = 2
+        SAFByte = 2
+        SAFDWord = 2
+        SAFInteger = 2
+        saFlags = 2
+        SAFLONG = 2
+        SAF_INTEGER = 2
+        SAF_LONG = 2
+        saInteger = 2
+        saInteger64 = 2
+        sbiByte = 2
+        sbiLong = 2
+        SDT_BITMASK = 2
+        SDT_INT = 2
+        SQL_BINARY = 2
+        SQL_INTEGER = 2
+        sysIDFTYPECONST = 2
+        sysIDFTYPELONG = 2
+        xSDTInt32 = 2
+        xSDTInteger = 2
+        SAFDataType_Integer = 2
+        SAFDataType_Long = 2
+        ' decimal
+        SAFDouble = 3
+        sbiDecimal = 3
+        SQL_CURRENCY = 3
+        xSDTBig = 3
+        SAFDataType_Money = 3
+        SAFDataType_Single = 3
+        ' yes/no
+        SAFBOOLEAN = 4
+        sbiBoolean = 4
+        SAFDataType_Boolean = 4
+        ' date
+        saDTDateTime = 5
+        SAFDATE = 5
+        SAFDateTime = 5
+        SAF_DATETIME = 5
+        saTimeStamp = 5
+        sbiDateTime = 5
+        SDT_TIMESTAMP = 5
+        SQL_DATE = 5
+        sysIDFTYPEDATE = 5
+        xSDTDate = 5
+        SAFDataType_Date = 5
+        ' link to another object
+        DATA_GROUP = 6
+        saDTLink = 6
+        saExpandable = 6
+        SAFApplicationData = 6
+        SAFLink = 6
+        SAFObject = 6
+        SAF_RELATION = 6
+        sbiReferenceOne = 6
+        SDT_OBJECT = 6
+        SQL_OBJECT = 6
+        sysIDFTYPELINK = 6
+        xSDTFieldLink = 6
+        SAFDataType_SAFObject = 6
+    End Enum
+
+    Public Enum ISAFFieldAttributeEnum
+        ATT_INDEX = 1
+        ATT_MUSTENTER = 2
+        ATT_MUSTSPECIFY = 3
+        ATT_NULLABLE = 4
+        ATT_UNIQUE = 5
+        ISAFField_ForeignKey = 6
+        ISAFField_Key = 7
+        ISAFField_Optional = 8
+        ISAFField_Searchable = 9
+        ISAFField_Unique = 10
+        ISAFFieldAttributeCached = 11
+        ISAFFieldAttributeIndex = 12
+        ISAFFieldAttributeUnique = 13
+        ISAFFieldAttributeUTF8 = 14
+        ISAFFieldAttributeVirtual = 15
+        KEY = 16
+        NOT_COMPARABLE = 17
+        NOT_NULL = 18
+        READ_ONLY = 19
+        RELATION = 20
+        SAF_FA_COMMONREADONLY = 21
+        SAF_FA_DEFAULT = 22
+        SAF_FA_LOCALIZEDREQUEST = 23
+        SAF_FA_MANDATORY = 24
+        SAF_FA_PRIMARYKEY = 25
+        SAFAttrForeignKey = 26
+        SAFAttrIndexed = 27
+        SAFAttrNotNull = 28
+        SAFAttrPopulated = 29
+        SAFAttrUnique = 30
+        SAFAutoValue = 31
+        SAFCanBeNull = 32
+        saFDAutoUpdate = 33
+        saFDBlankValue = 34
+        saFDNotNull = 35
+        saFDParentID = 36
+        saFDSystemField = 37
+        SAFHasProperty = 38
+        SAFHidden = 39
+        SAFIsCompute = 40
+        saFldInsert = 41
+        saFldMandatory = 42
+        saFldType = 43
+        saFldUpdate = 44
+        SAFMandatory = 45
+        SAFPrimaryKey = 46
+        SAFReadOnly = 47
+        SAFRelation = 48
+        SAFTemporary = 49
+        sbiFieldAttributeAutonumber = 50
+        sbiFieldAttributeCalculated = 51
+        sbiFieldAttributeNull = 52
+        sbiFieldAttributeRequired = 53
+        sbiFieldAttributeSysFields = 54
+        SYS_ALLOWNULL = 55
+        SYS_EXPORTABLE = 56
+        SYS_TEXTSEARCH = 57
+        SYS_TOTALIZE = 58
+        sysFLDBROWSABLE = 59
+        sysFLDINDEXABLE = 60
+        sysFLDREQUIRED = 61
+        sysFLDUPDATABLE = 62
+        xETAutoIncrement = 63
+        xETHidden = 64
+        xETMandatory = 65
+        xETNoEditable = 66
+        xETReadOnly = 67
+    End Enum
+
+    Public Enum IndexTypeEnum
+        DUP_INDEX = 1
+        INDEX_NO_UNIQUE = 2
+        INDEX_PRIMARY = 3
+        INDEX_UNIQUE = 4
+        IndexClustered = 5
+        indexEQ = 6
+        IndexNonClustered = 7
+        indexNonUnique = 8
+        IndexTypeClustered = 9
+        IndexTypeIndex = 10
+        IndexTypeUnique = 11
+        IndexUnique = 12
+        NonUniqueIndex = 13
+        NORMAL_ = 14
+        PRIMARY_INDEX = 15
+        PrimaryIndex = 16
+        SAF_IX_PRIMARY = 17
+        SAF_IX_RELATION = 18
+        SAF_IX_SECONDARY = 19
+        SAFIndexTypeAlternate = 20
+        SAFIndexTypeCluster = 21
+        SAFIndexTypeDXMap = 22
+        SAFNonUniqueIndex = 23
+        SAFPrimaryIndex = 24
+        SAFUniqueIndex = 25
+        saImportExportIndex = 26
+        saPrimaryIdx = 27
+        saSecondaryIdx = 28
+        saStandardIdx = 29
+        saSysIndex = 30
+        SPANISH_ = 31
+        sysINDEXTYPEPRIMARY = 32
+        sysINDEXTYPEUNIQUE = 33
+        sysINDEXTYPEUNIQUENOCASE = 34
+        UNIQUE_INDEX = 35
+        UniqueIndex = 36
+        xSAFITNoDuplicate = 37
+        xSAFITNonUnique = 38
+        xSAFITUnique = 39
+    End Enum
+
+    ' bit flags: links combine them with Or
+    Public Enum LinkAttributeEnum As Long
+        LATT_COMPOSITION = 1
+        LATT_MASTER_DELETE = 2
+        LATT_MEMBER_RECURSIVE = 4
+        LATT_OWNER_RECURSIVE = 8
+        LATT_USEringQuery = 16
+        LINK_DEEP_QUERY = 32
+        LINK_LAZY_INIT = 64
+        LINK_MEMBER_QUERY = 128
+        LINK_OWNER = 256
+        LinkAttributeExtended = 512
+        LinkAttributeMembers = 1024
+        LinkAttributeMultiple = 2048
+        LinkAttributeReadOnly = 4096
+        LinkCanAdd = 8192
+        LinkDeep = 16384
+        LinkGetSelect = 32768
+        LinkMemberQuery = 65536
+        LinkReferenced = 131072
+        lkChildAuto = 262144
+        lkChildRequired = 524288
+        lkMultiLink = 1048576
+        saAutoDelete = 2097152
+        SAF_LA_COMPOSITION = 4194304
+        SAF_LA_LOCAL = 8388608
+        SAF_LA_OBJECTAGGREGATION = 16777216
+        SAF_LA_SERVERPARAM = 33554432
+        SAFGenericCode = 67108864
+        SAFLink_FullAutoUpdate = 134217728
+        SAFLink_NoAutoDelete = 268435456
+        SAFLink_NoAutoInsert = 536870912
+        SAFLinkTypeManyToOne = 1073741824
+        SAFLinkTypeOneToMany = 2147483648
+        SAFMemberLink = 4294967296
+        SAFReadColl = 8589934592
+        SAFReadLink = 17179869184
+        SAFReadWrite = 34359738368
+        saLink11 = 68719476736
+        saLink1N = 137438953472
+        saLinkAll = 274877906944
+        saLinkMaster = 549755813888
+        saMemberrelation = 1099511627776
+        sbiTypeFastExecute = 2199023255552
+        sysLINKATTBROWSABLE = 4398046511104
+        sysLINKATTEXTERNAL = 8796093022208
+        sysLINKATTUPDATABLE = 17592186044416
+        xLALookup = 35184372088832
+    End Enum
+
+    Public Enum LogActionEnum
+        ACTION_CODE = 1
+        LogActionSave = 2
+        SAF_LA_UPDATE = 3
+        SAF_LOG_Update = 4
+        SAFEdited = 5
+        SAFLogActionUpdate = 6
+        SAFLogUpdate = 7
+        saLogModify = 8
+        saLogUpdate = 9
+        sbiLogActionInsert = 10
+        sysLOGACTIONUPDATE = 11
+        xALInfo = 12
+    End Enum
+
+    Public Enum SAFRecordSetType
+        RS_KEYSET = 1
+        RS_STATIC = 2
+        SAF_RS_Cursor = 3
+        SAFFastRecordSet = 4
+        SAFForwardOnly = 5
+        SAFKeyset = 6
+        SAFReadOnly = 7
+        SAFReadWrite = 8
+        saReadOnly = 9
+        saRSReadOnly = 10
+        sbiRecordSetReadOnly = 11
+        sysADORECORDSET = 12
+        xRSReadOnly = 13
+    End Enum
+
+    ' bit flags
+    Public Enum SQLExecuteEnum
+        SQL_EXECUTE_DEFAULT = 1
+        SQLExecuteLocalOnly = 2
+        SQLExecuteNoLog = 4
+        SQLExecuteQuery = 8
+    End Enum
+
+    Public Enum ISAFConnectAttributeEnum
+        ISAFConnect_LastTS = 1
+    End Enum
+
+    Public Enum enuSAFNotifies
+        enuSAFInitProgress = 1
+        enuSAFProgress = 2
+        enuSAFSetMessage = 3
+    End Enum
+
+    ' every name is the default, 0
+    Public Enum SAFFindDirectionEnum
+        FindDown = 0
+        FindForward = 0
+        FindFwdFromStart = 0
+        FindNext = 0
+        SAF_FD_DEFAULT = 0
+        SAFFindDirectionSingleRecordForward = 0
+        SAFFindFirst = 0
+        SAFFindForward = 0
+        saFindFirst = 0
+        sysFINDTOP = 0
+        xFDFirst = 0
+    End Enum
+
+    ' full audit, the level the business objects compare GetAudit with
+    Public Enum SAFAuditEnum
+        saAuditon = 4
+        SAFAuditFull = 4
+    End Enum
+
+    Public Enum LogLevel
+        sysLOGLEVELFULL = 4
+    End Enum
+
+    Public Enum SAFLanguageEnum
+        ' the language asked for first
+        ENU = 2
+        SAFLangCurrent = 2
+        SAF_LANG_VB = 2
+        SAF_LN_CURRENT = 2
+        SAF_Language_SERB_LAT = 2
+        saLanguageCurrent = 2
+        saNationalLanguage = 2
+        sbiLanguageDefault = 2
+        xELSessionLanguage = 2
+        ' the language to fall back on
+        DEFAULT_LANGUAGE = 1
+        SAFLangEnglish = 1
+        SAF_LANG_On = 1
+        SAF_LN_DEFAULT = 1
+        SAF_Language_ENG = 1
+        saLanguageDefault = 1
+        saSystemLanguage = 1
+        sbiLanguageUser = 1
+        xELTable = 1
+    End Enum
+
+End Namespace
