@@ -230,6 +230,8 @@ Case "AggregateRecords"
 	Return AggregateRecords(params)
 Case "FindLastCost"
 	Return FindLastCost(params)
+Case "CountCost"
+	Return CountCost(params)
 End Select
 Return mData.Execute(name, params, 0)
 End Function

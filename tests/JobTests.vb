@@ -224,6 +224,7 @@ Public Class JobTests
         Assert.True(CBool(s.Open("GRDepartment").Execute("AfterUpdate")))
         Assert.Null(s.Open("DRStore").Execute("AfterUpdate"))
         Assert.Null(s.Open("GRArticle").Execute("AfterUpdate"))
+        Assert.Null(s.Open("GRArticle").Execute("CountCost"))
         For Each type In Types
             Assert.True(CBool(s.Open(type).Execute("UpdateTableStruc")))
         Next

@@ -48,7 +48,7 @@ Namespace SAFTypeLibNET
             Dim obj As ISAFObject
             Dim found As Type = Nothing
             If source.TrimStart().StartsWith("SELECT", StringComparison.OrdinalIgnoreCase) Then
-                obj = New SAFObjectImpl With {.Query = source}
+                obj = New SAFObjectImpl(True) With {.Query = source}
             ElseIf BusinessClasses().TryGetValue(source & "_NET." & source, found) Then
                 obj = CType(Activator.CreateInstance(found), ISAFObject)
             Else

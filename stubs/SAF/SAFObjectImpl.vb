@@ -36,15 +36,24 @@ Namespace SAFTypeLibNET
         Private mOrder As String = ""
 
         ''' <summary>
-        ''' The table a query "SELECT * FROM X" names, else "" (a statement, read only).
+        ''' The table a query "SELECT * FROM X" names, else "".
         ''' </summary>
         Friend Shared Function TableOf(ByVal query As String) As String
             Return Regex.Match(If(query, ""), "^\s*SELECT\s+\*\s+FROM\s+\[?(\w+)\]?\s*$", RegexOptions.IgnoreCase).Groups(1).Value
         End Function
 
+        ''' <summary>
+        ''' True for an object over a SELECT statement, which is read only whatever the statement.
+        ''' </summary>
+        Private ReadOnly mStatement As Boolean
+
+        Friend Sub New(Optional ByVal statement As Boolean = False)
+            mStatement = statement
+        End Sub
+
         Private ReadOnly Property Table As String
             Get
-                Return TableOf(mQuery)
+                Return If(mStatement, "", TableOf(mQuery))
             End Get
         End Property
 
