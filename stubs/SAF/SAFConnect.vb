@@ -55,7 +55,7 @@ Namespace SAFTypeLibNET
 
         Public Property Attributes(ByVal index As ISAFConnectAttributeEnum) As Object Implements ISAFConnect.Attributes
             Get
-                Return If(mAttributes.ContainsKey(index), mAttributes(index), Nothing)
+                Return mAttributes.GetValueOrDefault(index)
             End Get
             Set(ByVal value As Object)
                 mAttributes(index) = value

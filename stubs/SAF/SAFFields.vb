@@ -45,7 +45,7 @@ Namespace SAFTypeLibNET
 
         Public Property Attributes(ByVal index As ISAFFieldAttributeEnum) As Object Implements ISAFField.Attributes
             Get
-                Return If(mAttributes.ContainsKey(index), mAttributes(index), Nothing)
+                Return mAttributes.GetValueOrDefault(index)
             End Get
             Set(ByVal value As Object)
                 mAttributes(index) = value

@@ -31,9 +31,6 @@ Namespace SAFTypeLibNET
         Private ReadOnly mLinks As New Dictionary(Of String, ISAFObject)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly mAttributes As New Dictionary(Of ISAFObjectAttributeEnum, Object)
         Private ReadOnly mLinkProperty As New SAFProperty
-        Private mQuery As String = ""
-        Private mFilter As String = ""
-        Private mOrder As String = ""
 
         ''' <summary>
         ''' The table a query "SELECT * FROM X" names, else "".
@@ -53,7 +50,7 @@ Namespace SAFTypeLibNET
 
         Private ReadOnly Property Table As String
             Get
-                Return If(mStatement, "", TableOf(mQuery))
+                Return If(mStatement, "", TableOf(Query))
             End Get
         End Property
 
@@ -92,11 +89,11 @@ Namespace SAFTypeLibNET
         End Function
 
         Public Function Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements ISAFObject.Requery
-            Dim sql = If(Table <> "", "SELECT * FROM [" & Table & "]", TSql.Rewrite(mQuery))
-            If mFilter <> "" OrElse mOrder <> "" Then
+            Dim sql = If(Table <> "", "SELECT * FROM [" & Table & "]", TSql.Rewrite(Query))
+            If Filter <> "" OrElse Order <> "" Then
                 If Table = "" Then sql = "SELECT * FROM (" & sql & ")"
-                If mFilter <> "" Then sql &= " WHERE " & TSql.Rewrite(mFilter)
-                If mOrder <> "" Then sql &= " ORDER BY " & mOrder
+                If Filter <> "" Then sql &= " WHERE " & TSql.Rewrite(Filter)
+                If Order <> "" Then sql &= " ORDER BY " & Order
             End If
             Dim result = mConnect.Read(sql)
             mColumns = result.Columns
@@ -118,9 +115,7 @@ Namespace SAFTypeLibNET
         Private Shared Function FromDb(ByVal value As Object, ByVal f As SAFField) As Object
             If f Is Nothing OrElse IsDBNull(value) Then Return value
             Select Case f.FType
-                Case SAFDataType.SAFDate
-                    If TypeOf value Is String Then Return Date.Parse(CStr(value), Globalization.CultureInfo.InvariantCulture)
-                    Return Date.FromOADate(CDbl(value))
+                Case SAFDataType.SAFDate : Return Date.Parse(CStr(value), Globalization.CultureInfo.InvariantCulture)
                 Case SAFDataType.SAFBoolean : Return CLng(value) <> 0
                 Case SAFDataType.SAFChar : Return CStr(value)
                 Case Else : Return value
@@ -435,8 +430,7 @@ Namespace SAFTypeLibNET
         Public Property Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
             Get
                 If index = ISAFObjectAttributeEnum.SAFAttrIsNewRecord Then Return Not EOF AndAlso Not BOF AndAlso mRows(mPos).IsNew
-                If mAttributes.ContainsKey(index) Then Return mAttributes(index)
-                Return If(index = ISAFObjectAttributeEnum.saErrorDescription, "", Nothing)
+                Return mAttributes.GetValueOrDefault(index, If(index = ISAFObjectAttributeEnum.saErrorDescription, "", Nothing))
             End Get
             Set(ByVal value As Object)
                 mAttributes(index) = value
@@ -449,32 +443,11 @@ Namespace SAFTypeLibNET
             End Get
         End Property
 
-        Public Property Query As String Implements ISAFObject.Query
-            Get
-                Return mQuery
-            End Get
-            Set(ByVal value As String)
-                mQuery = value
-            End Set
-        End Property
+        Public Property Query As String = "" Implements ISAFObject.Query
 
-        Public Property Filter As String Implements ISAFObject.Filter
-            Get
-                Return mFilter
-            End Get
-            Set(ByVal value As String)
-                mFilter = If(value, "")
-            End Set
-        End Property
+        Public Property Filter As String = "" Implements ISAFObject.Filter
 
-        Public Property Order As String Implements ISAFObject.Order
-            Get
-                Return mOrder
-            End Get
-            Set(ByVal value As String)
-                mOrder = If(value, "")
-            End Set
-        End Property
+        Public Property Order As String = "" Implements ISAFObject.Order
 
         Public ReadOnly Property LinkProperty As ISAFProperty Implements ISAFObject.LinkProperty
             Get
