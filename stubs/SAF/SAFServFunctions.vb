@@ -75,10 +75,10 @@ Namespace ServFunctions
                 Dim shown As New List(Of String)
                 Dim n As Integer = 1
                 Do While index.Exists("Field_" & n)
-                    Dim column = CStr(ParamsValue(index, "Field_" & n))
-                    values.Add(obj.Field(column))
+                    Dim column = CStr(ParamsValue(index, "Field_" & n)), value = obj.Field(column)
+                    values.Add(value)
                     where &= " AND [" & column & "] = @p" & n & " COLLATE NOCASE"
-                    shown.Add(column & " = '" & CStr(If(IsDBNull(obj.Field(column)), "", obj.Field(column))) & "'")
+                    shown.Add(column & " = '" & CStr(If(IsDBNull(value), "", value)) & "'")
                     n += 1
                 Loop
                 If CLng(connect.Scalar("SELECT COUNT(*) FROM [" & table & "] WHERE " & where, values.ToArray())) > 0 Then
