@@ -36,7 +36,7 @@ Module Program
                 If args.Length < 5 Then Return Usage()
                 obj = Open(type, args(3))
                 Do While Not obj.EOF
-                    Console.WriteLine(String.Join(vbTab, args(4).Split(","c).Select(Function(f) CStr(obj.Field(f)))))
+                    Console.WriteLine(String.Join(vbTab, args(4).Split(","c).Select(Function(f) obj.Field(f) & "")))
                     obj.NextRec()
                 Loop
             Case "validate"
