@@ -252,7 +252,7 @@ Public Class DRStore
         ' An empty DXCode is generated. A filled one is overwritten with Code only when the
         ' UpdateRegisterXML user option is on. This runs before CheckUniqueFields, so a generated
         ' or copied value is checked for uniqueness too.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = GetDXCode(mData, "")
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
             mData.Field("DXCode") = mData.Field("Code")
@@ -265,7 +265,7 @@ Public Class DRStore
         ' And 260 = 4.
         mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
         ' ExportCode is filled only when empty. Unlike DXCode, no user option ever overwrites it.
-        If CStr(mData.Field("ExportCode")) = "" Then
+        If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then
             mData.Field("ExportCode") = GetDXCode(mData, "")
         End If
         ' CheckUniqueFields returns "" when no unique field clashes. Any other text is the error
@@ -277,8 +277,10 @@ Public Class DRStore
             ' dropped with it.
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeInitialised) = False
-            ' The message goes into mData's attributes, where the caller of Update can read it.
+            ' The message goes into mData's attributes and this object's, where the caller of
+            ' Update can read it.
             mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeErrorDescription) = tmpStr
+            mErrorDescription = tmpStr
             Return False
         End If
         Dim res = mData.Update()

@@ -199,6 +199,7 @@ mSAFConnect.ExecuteSQL("UPDATE A SET FindLastCost=1 FROM " & fromStr & " WHERE "
             pCallBack.Notify(1001, enuSAFNotifies.enuSAFSetMessage, "", Nothing)
         End If
 parsError:
+        Dim lastError As Integer = Err.Number
         On Error Resume Next
         If Trim(tmpTable) <> "" Then
             mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & tmpTable & "', N'U') IS NOT NULL DROP TABLE " & tmpTable, SQLExecuteEnum.SQLExecuteNoLog Or SQLExecuteEnum.SQLExecuteQuery)
@@ -212,7 +213,7 @@ parsError:
             ParamsValue(params, "ReturnID") = ParamsValue(params, "ID", 1)
         End If
 
-        Return True
+        Return lastError = 0
 
     End Function
 
@@ -1020,7 +1021,7 @@ End Function
     End Function
 
     Private Function ISAFObjectImpl_Update() As Boolean Implements ISAFObject.Update
-        If mData.Field("DXCode") = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = GetDXCode(mData, "")
         Else
             If mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
@@ -1033,7 +1034,7 @@ End Function
         mData.Field("TS") = Now()
         mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
 
-        If mData.Field("ExportCode") = "" Then
+        If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then
             mData.Field("ExportCode") = GetDXCode(mData, "")
         End If
         Dim fields As String = CheckUniqueFields(mData)
@@ -1041,6 +1042,7 @@ End Function
             ISAFObjectImpl_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.ISAFObject_Updated) = False
             mData.Attributes(ISAFObjectAttributeEnum.ISAFObject_ValidationError) = fields
+            mErrorDescription = fields
             Return False
         End If
         result = mData.Update

@@ -43,8 +43,8 @@ Public Class GRArticleCat
             ' stay in step.
             Dim objName As String = Left(ISAFObject_SAFType, Len(ISAFObject_SAFType) - 3)
 
-            ' The duplicate-name check is skipped when Category is blank after trimming.
-            If Trim(mData.Field("Category")) <> "" Then
+            ' The duplicate-name check is skipped when Category is null or blank after trimming.
+            If Not IsDBNull(mData.Field("Category")) AndAlso Trim(mData.Field("Category")) <> "" Then
                 ' Finds any article that is linked to this category and is also linked to more
                 ' than one category with the same Category text. The name is trimmed and single
                 ' quotes are doubled, because it is embedded in the SQL as an N'' literal.
@@ -54,7 +54,7 @@ Public Class GRArticleCat
                     " inner join " + objName + "Cat B with (nolock)" & _
                     " on A.ID" + objName + "Cat=B.ID" & _
                     vbNewLine + "where B.Category=N'" + Replace(Trim(mData.Field("Category")), "'", "''") + "'" & _
-                    vbNewLine + "      and A.ID in (select ID" + objName & _
+                    vbNewLine + "      and A.ID" + objName + " in (select ID" + objName & _
                     " from " + objName + "CatRel where ID" + objName + "Cat=" & _
                     mData.Field("ID") & ")" + vbNewLine + "group by A.ID" + objName & _
                     ", B.Category" & vbNewLine + "having Count(*)>1", "", "", "", SAFRecordSetType.saReadOnly)
@@ -329,7 +329,7 @@ Public Class GRArticleCat
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
         ' An empty DXCode is generated. A DXCode that is already set is overwritten with Code only
         ' when the UpdateRegisterXML user option is on; otherwise it is left as it is.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
             mData.Field("DXCode") = mData.Field("Code")
@@ -351,6 +351,7 @@ Public Class GRArticleCat
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saAttributesErrorHandled) = False
             mData.Attributes(ISAFObjectAttributeEnum.saAttributesErrorMessage) = msg
+            mErrorDescription = msg
             Return False
         End If
 
@@ -567,8 +568,8 @@ Public Class GRArticleCat
                     foreignKeys(15, 2) = False
                     Return foreignKeys
                 Case ISAFObjectAttributeEnum.saAttributesErrorMessage
-                    ' Returns the message set by the last failed IsValid check; it is not cleared
-                    ' when a later check passes.
+                    ' Returns the message set by the last failed IsValid check or refused Update;
+                    ' it is not cleared when a later check passes.
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.saAttributesIsCloned
                     Return False

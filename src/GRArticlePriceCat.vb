@@ -237,7 +237,7 @@ Public Class GRArticlePriceCat
 		' An empty DXCode is generated. A filled one is overwritten with Code only when the user
 		' option UpdateRegisterXML is set, so DXCode is never empty before the uniqueness check
 		' runs.
-		If CStr(mData.Field("DXCode")) = "" Then
+		If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
 			mData.Field("DXCode") = GetDXCode(mData, "")
 		ElseIf CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False)) Then
 			mData.Field("DXCode") = mData.Field("Code")
@@ -255,6 +255,7 @@ Public Class GRArticlePriceCat
 			ISAFObject_CancelUpdate()
 			mData.Attributes(ISAFObjectAttributeEnum.SAF_OA_MODIFY) = False
 			mData.Attributes(ISAFObjectAttributeEnum.SAF_OA_ErrorDescription) = rs
+			mErrorDescription = rs
 			Return False
 		End If
 

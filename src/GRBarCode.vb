@@ -242,7 +242,7 @@ Public Class GRBarCode
 	Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
 		' An empty DXCode is generated. A filled one is replaced by Code on every save while the
 		' UpdateRegisterXML user option is on.
-		If CStr(mData.field("DXCode")) = "" Then
+		If IsDBNull(mData.field("DXCode")) OrElse CStr(mData.field("DXCode")) = "" Then
 			mData.field("DXCode") = GetDXCode(mData, "")
 		Else
 			If CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False)) Then
@@ -263,6 +263,7 @@ Public Class GRBarCode
 			ISAFObject_CancelUpdate()
 			mData.Attributes(ISAFObjectAttributeEnum.xETSuccessfulOperation) = False
 			mData.Attributes(ISAFObjectAttributeEnum.xETErrorDescription) = mErrMsg
+			mErrorDescription = mErrMsg
 			Return False
 		End If
 		Dim mOK As Boolean = mData.Update

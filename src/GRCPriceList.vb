@@ -396,7 +396,7 @@ Public Class GRCPriceList
     Private Function ISAFObject_Update() As Boolean Implements SAFTypeLibNET.ISAFObject.Update
         ' An empty DXCode is generated. Otherwise, when the user option is on, DXCode is
         ' overwritten with Code.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
             mData.Field("DXCode") = mData.Field("Code")
@@ -415,6 +415,7 @@ Public Class GRCPriceList
             Call ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.SERVER_ERROR) = False
             mData.Attributes(ISAFObjectAttributeEnum.ERROR_DESCRIPTION) = uniqueField
+            mErrorDescription = uniqueField
             Return False
         Else
             Return mData.Update()

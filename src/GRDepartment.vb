@@ -168,7 +168,7 @@ Public Class GRDepartment
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.SAFIsCompute) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFAutoValue) = True
-                .IndexType = IndexTypeEnum.SAFUniqueIndex
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With
             .Add(fld)
             fld = .newField()
@@ -187,7 +187,7 @@ Public Class GRDepartment
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.SAFIsCompute) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFAutoValue) = True
-                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(fld)
             fld = .newField()
@@ -197,7 +197,7 @@ Public Class GRDepartment
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.SAFIsCompute) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFAutoValue) = True
-                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(fld)
             fld = .newField()
@@ -306,7 +306,7 @@ Public Class GRDepartment
     Private Function Update() As Boolean Implements ISAFObject.Update
         ' An empty DXCode is always generated. A DXCode that is already set is overwritten with
         ' Code only when the user option UpdateRegisterXML is on.
-        If mData.Field("DXCode") = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData)
         Else
             If CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False)) Then
@@ -320,7 +320,7 @@ Public Class GRDepartment
         ' Clears only bit &H100 and keeps the others; for example, &H105 becomes &H005.
         mData.Field("SYS_FLAGS") = mData.Field("SYS_FLAGS") And Not &H100
 
-        If mData.Field("ExportCode") = "" Then
+        If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then
             mData.Field("ExportCode") = SAFServFunctions.GetDXCode(mData)
         End If
         ' A non-empty message means a unique field clashes. The edit is then cancelled and nothing
@@ -331,6 +331,7 @@ Public Class GRDepartment
             ' The error is stored after CancelUpdate, so callers read this message through
             ' SAFLastError.
             mData.Attributes(ISAFObjectAttributeEnum.SAFLastError) = strMsg
+            mErrorDescription = strMsg
             mData.Attributes(ISAFObjectAttributeEnum.SAFForceUpdate) = False
             Return False
         End If
@@ -549,8 +550,8 @@ Public Class GRDepartment
                            {"GRArtCompletion", "IDGRDEPARTMENT", True}, _
                            {"GRArtCompletionRow", "IDGRDEPARTMENT", True}}
                     Return links
-                ' Returns this object's own message, which is set by IsValid. Errors raised in
-                ' mData during Update are kept on mData instead.
+                ' Returns this object's own message, which is set by IsValid and by a refused
+                ' Update.
                 Case ISAFObjectAttributeEnum.SAFLastError
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.SAFIsLocked

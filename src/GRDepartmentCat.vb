@@ -64,16 +64,16 @@ Public Class GRDepartmentCat
             tn = Left(SAFType, Len(SAFType) - 3) 'Remove the Cat from the SAFType
             ' A record may be linked to several categories, but not to two with the same Category
             ' text. The query takes the records linked to this category and returns any that are
-            ' linked more than once to categories with this Category value. An empty Category
-            ' skips the check.
-            If Trim(mData.field("Category")) <> "" Then
+            ' linked more than once to categories with this Category value. An empty or null
+            ' Category skips the check.
+            If Not IsDBNull(mData.field("Category")) AndAlso Trim(mData.field("Category")) <> "" Then
                 'Check that no record is linked to two categories with the same name
                 objectRS = mSAFConnect.Parent.InitObject( _
                     "select top 1 A.ID" & tn & ", B.Category" _
                     & vbCrLf & "from " & tn & "CatRel A with (nolock) inner join " & tn & "Cat B with (nolock) on A.ID" _
                         & tn & "Cat=B.ID" _
                         & vbCrLf & "where B.Category=N'" & Replace(Trim(mData.field("Category")), "'", "''") & "'" _
-                            & vbCrLf & "      and A.ID in (select ID" & tn & " from " & tn & "CatRel where ID" & tn & "Cat=" _
+                            & vbCrLf & "      and A.ID" & tn & " in (select ID" & tn & " from " & tn & "CatRel where ID" & tn & "Cat=" _
                             & CType(mData.field("ID"), String) & ")" _
                             & vbCrLf & "group by A.ID" & tn & ", B.Category" _
                             & vbCrLf & "having Count(*)>1", "", "", "", SAFRecordSetType.sysADORECORDSET)
@@ -291,7 +291,7 @@ Public Class GRDepartmentCat
     ''' </summary>
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
         'Verify if the code is filled
-        If CStr(mData.field("DXCode")) = "" Then
+        If IsDBNull(mData.field("DXCode")) OrElse CStr(mData.field("DXCode")) = "" Then
             mData.field("DXCode") = ServFunctions.SAFServFunctions.GetDXCode(mData, "")
         ElseIf CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False)) Then
             mData.field("DXCode") = mData.field("Code") 'during the time a udate is made to the code there is no uniqueness of this field. In sysDocS it is unique in sysDocX
@@ -309,6 +309,7 @@ Public Class GRDepartmentCat
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.sysOBJSPECIALUPDATE) = False
             mData.Attributes(ISAFObjectAttributeEnum.sysOBJDescription) = s
+            mErrorDescription = s
             ISAFObject_Update = False
             Exit Function
         End If
@@ -501,7 +502,7 @@ Public Class GRDepartmentCat
                 Cascade(6, 1) = "IDGRDEPARTMENTCAT"
                 Cascade(6, 2) = False
                 Return Cascade
-            ' Only IsValid sets this text. Until it has run, it is empty.
+            ' Only IsValid and a refused Update set this text. Until then, it is empty.
             Case ISAFObjectAttributeEnum.sysOBJDescription
                 Return mErrorDescription
             Case ISAFObjectAttributeEnum.sysOBJREADONLY

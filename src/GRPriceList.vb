@@ -51,7 +51,7 @@ Partial Public Class GRPriceList
             mSAFConnect.ExecuteSQL("UPDATE L  SET IDGRPriceList=NULL from L_SDInvoice L, GDocument D WHERE D.ID=L.IDRef AND L.IDGRPriceList=" & CInt(mData.Field("ID")) & " AND D.DocDate<" & SQLDate(dDat), SQLExecuteEnum.SQLExecuteNoLog)
             mSAFConnect.ExecuteSQL("UPDATE L  SET IDGRPriceList=NULL from L_PDOrder L, GDocument D WHERE D.ID=L.IDRef AND L.IDGRPriceList=" & CInt(mData.Field("ID")) & " AND D.DocDate<" & SQLDate(dDat), SQLExecuteEnum.SQLExecuteNoLog)
             mSAFConnect.ExecuteSQL("UPDATE L  SET IDGRPriceList=NULL from L_PDReceiptD L, GDocument D WHERE D.ID=L.IDRef AND L.IDGRPriceList=" & CInt(mData.Field("ID")) & " AND D.DocDate<" & SQLDate(dDat), SQLExecuteEnum.SQLExecuteNoLog)
-            mSAFConnect.ExecuteSQL("UPDATE L  SET IDGRPriceList=NULL from L_PDInvoice L, GDocument D WHERE D.ID=L.IDRef AND L.IDGRPriceList=" & CInt(mData.Field("ID")) & " AND D.DocDate<" & SQLDate(dDat), SQLExecuteEnum.SQLExecuteLocalOnly)
+            mSAFConnect.ExecuteSQL("UPDATE L  SET IDGRPriceList=NULL from L_PDInvoice L, GDocument D WHERE D.ID=L.IDRef AND L.IDGRPriceList=" & CInt(mData.Field("ID")) & " AND D.DocDate<" & SQLDate(dDat), SQLExecuteEnum.SQLExecuteNoLog)
             mSAFConnect.ExecuteSQL("UPDATE R  SET IDGRPriceList=NULL from SDOrderRow R, GDocument D WHERE D.ID=R.IDDoc AND R.IDGRPriceList=" & CInt(mData.Field("ID")) & " AND D.DocDate<" & SQLDate(dDat), SQLExecuteEnum.SQLExecuteNoLog)
             mSAFConnect.ExecuteSQL("UPDATE R  SET IDGRPriceList=NULL from DDStoreDRow R, GDocument D WHERE D.ID=R.IDDoc AND R.IDGRPriceList=" & CInt(mData.Field("ID")) & " AND D.DocDate<" & SQLDate(dDat), SQLExecuteEnum.SQLExecuteNoLog)
             mSAFConnect.ExecuteSQL("UPDATE R  SET IDGRPriceList=NULL from SDInvoiceRow R, GDocument D WHERE D.ID=R.IDDoc AND R.IDGRPriceList=" & CInt(mData.Field("ID")) & " AND D.DocDate<" & SQLDate(dDat), SQLExecuteEnum.SQLExecuteNoLog)
@@ -461,7 +461,7 @@ Partial Public Class GRPriceList
 
         ' An empty DXCode gets a generated one. A filled one is overwritten with Code only when
         ' the user option UpdateRegisterXML is on.
-        If mData.Field("DXCode") = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData)
         ElseIf CBool(mSAFConnect.GetUserOption(, "GDocument", "UpdateRegisterXML", 0, False)) Then
             mData.Field("DXCode") = mData.Field("Code")
@@ -479,6 +479,7 @@ Partial Public Class GRPriceList
             CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.SAFForceRequery) = False
             mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription) = strMsg
+            mErrorDescription = strMsg
             Return False
         End If
         bOK = mData.Update

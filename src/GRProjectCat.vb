@@ -42,12 +42,12 @@ Public Class GRProjectCat
                 ' "GRProjectCat" gives "GRProject", so the query reads GRProjectCatRel and
                 ' GRProjectCat.
                 Dim ClassName As String = Left(Me.ISAFObject_SAFType, Len(Me.ISAFObject_SAFType) - 3)
-                If Trim(mData.Field("Category")) <> "" Then
+                If Not IsDBNull(mData.Field("Category")) AndAlso Trim(mData.Field("Category")) <> "" Then
                     ' The check looks for any item linked through the relation table to this
                     ' category and also to another category with the same trimmed Category text; a
                     ' row found means a duplicate. Quotes in the category are doubled before being
                     ' placed in the SQL literal.
-                    defClass = mSAFConnect.Parent.InitObject("select top 1 A.ID" & ClassName & ", B.Category" & vbCrLf & "from " & ClassName & "CatRel A with (nolock) inner join " & ClassName & "Cat B with (nolock) on A.ID" & ClassName & "Cat=B.ID" & vbCrLf & "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & "      and A.ID in (select ID" & ClassName & " from " & ClassName & "CatRel where ID" & ClassName & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & "group by A.ID" & ClassName & ", B.Category" & vbCrLf & "having Count(*)>1", "", "", "", SAFRecordSetType.SAF_RS_Cursor)
+                    defClass = mSAFConnect.Parent.InitObject("select top 1 A.ID" & ClassName & ", B.Category" & vbCrLf & "from " & ClassName & "CatRel A with (nolock) inner join " & ClassName & "Cat B with (nolock) on A.ID" & ClassName & "Cat=B.ID" & vbCrLf & "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & "      and A.ID" & ClassName & " in (select ID" & ClassName & " from " & ClassName & "CatRel where ID" & ClassName & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & "group by A.ID" & ClassName & ", B.Category" & vbCrLf & "having Count(*)>1", "", "", "", SAFRecordSetType.SAF_RS_Cursor)
                     If Not defClass.EOF Then
                         mErrorDescription = mSAFConnect.Parent.Translate("Err_CatName", SAFLanguageEnum.SAF_LANG_VB, SAFLanguageEnum.SAF_LANG_On) & " " & mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.SAF_LANG_VB, SAFLanguageEnum.SAF_LANG_On)
                         Return False
@@ -292,7 +292,7 @@ Public Class GRProjectCat
         ' DXCode is filled before CheckUniqueFields so that a generated or copied value is also
         ' tested for uniqueness. A DXCode that is already set is overwritten with Code only when
         ' the user option is on.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
             mData.Field("DXCode") = mData.Field("Code")
@@ -310,6 +310,7 @@ Public Class GRProjectCat
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.ATT_RECORDISDIRTY) = False
             mData.Attributes(ISAFObjectAttributeEnum.ATT_ERRORDESCRIPTION) = strError
+            mErrorDescription = strError
             Return False
         Else
             Return mData.Update()

@@ -401,7 +401,7 @@ Public Class GRTax
 
         ' An empty DXCode gets a generated one. A non-empty one is overwritten with Code only when
         ' the UpdateRegisterXML user option is set.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = ServFunctions.SAFServFunctions.GetDXCode(mData, "")
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
             mData.Field("DXCode") = mData.Field("Code")
@@ -412,7 +412,7 @@ Public Class GRTax
         ' 1 = 1, while 3 And (3 Xor 256) = 3 And 259 = 3.
         mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
 
-        If CStr(mData.Field("ExportCode")) = "" Then
+        If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then
             ' zadáme kód pro export a importovani zpet do SAFu
             mData.Field("ExportCode") = ServFunctions.SAFServFunctions.GetDXCode(mData, "")
         End If
@@ -425,6 +425,7 @@ Public Class GRTax
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.sbiAttributeDeferred) = False
             mData.Attributes(ISAFObjectAttributeEnum.sbiAttributeError) = ret
+            mErrorDescription = ret
             Return False
         End If
 
@@ -684,8 +685,7 @@ Public Class GRTax
                     res(28, 2) = True
                     Return res
                 Case ISAFObjectAttributeEnum.sbiAttributeError
-                    ' This holds the message set by IsValid, not the one set on mData by a failed
-                    ' Update.
+                    ' This holds the message set by IsValid or by a failed Update.
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.sbiAttributeHasHistory
                     Return False

@@ -337,7 +337,7 @@ Public Class GRUnit
         Dim ReturnMessage As String
 
         'Update DXCODE
-        If CStr(mData.Field("DXCode")) = "" Then '     If DXCode field is EMPTY_STRING....
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then '     If DXCode field is EMPTY_STRING....
             mData.Field("DXCode") = ServFunctions.SAFServFunctions.GetDXCode(mData) '    ...Get DXCode value
         Else '                                    If DXCode field is NOT EMPTY_STRING...
             ' Only a DXCode that is already set is overwritten with Code. A freshly generated one
@@ -363,6 +363,7 @@ Public Class GRUnit
             ISAFObject_CancelUpdate()
             mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrIsDirty) = False
             mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrDescription) = ReturnMessage
+            mErrorDescription = ReturnMessage
             Return False
         End If
 
@@ -572,8 +573,7 @@ Public Class GRUnit
                     Return pCases
 
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrDescription
-                    ' Returns only the text set by IsValid, not the message the unique-field check
-                    ' stores on mData.
+                    ' Returns the text set by IsValid or by a failed unique-field check.
                     Return mErrorDescription
 
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrAutoDelete

@@ -311,7 +311,7 @@ Public Class GRProject
         ' A blank DXCode is always generated, even when the UpdateRegisterXML option is on. A
         ' DXCode that is already set is overwritten with Code only when that option is on. DXCODE
         ' has a unique index, so copying Code here depends on Code being unique as well.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = GetDXCode(mData, "")
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
             mData.Field("DXCode") = mData.Field("Code")
@@ -324,7 +324,7 @@ Public Class GRProject
         ' ExportCode is filled only when blank, so an export code set by the user or an import is
         ' never overwritten. This runs after the DXCode step, so the record passed to GetDXCode
         ' already carries its DXCode.
-        If CStr(mData.Field("ExportCode")) = "" Then
+        If IsDBNull(mData.Field("ExportCode")) OrElse CStr(mData.Field("ExportCode")) = "" Then
             mData.Field("ExportCode") = GetDXCode(mData, "")
         End If
         Dim ErrMsg As String
@@ -338,6 +338,7 @@ Public Class GRProject
             CType(Me, ISAFObject).CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
             mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = ErrMsg
+            mErrorDescription = ErrMsg
             Return False
         Else
             Update = mData.Update()

@@ -35,14 +35,14 @@ Public Class JobTests
     Public Sub SaveGeneratesCodesStampsTimeAndClearsBit256()
         Dim s As New Store
         For Each type In CodeTypes
-            Dim id = s.Add(type, "CODE", "C1", "NAME", "N1", "SYS_FLAGS", 263)
+            Dim id = s.Add(type, "CODE", "C1", "NAME", "N1", "SYS_FLAGS", 263, "DXCODE", DBNull.Value)
             Dim row = s.Open(type, "ID=" & id)
             Assert.Equal(7L, CLng(row.Field("SYS_FLAGS")))
             Assert.Equal(32, CStr(row.Field("DXCODE")).Length)
             Assert.False(IsDBNull(row.Field("TS")))
         Next
         For Each type In {"GRProject", "GRArticle", "GRDepartment", "GRTax", "DRStore"}
-            Assert.Equal(32, CStr(s.Read(type, 1, "EXPORTCODE")).Length)
+            Assert.Equal(32, CStr(s.Read(type, s.Add(type, "CODE", "C2", "NAME", "N2", "EXPORTCODE", DBNull.Value), "EXPORTCODE")).Length)
         Next
         Assert.InRange(CDate(s.Read("GRProject", 1, "TS")), Now.AddMinutes(-1), Now)
     End Sub
@@ -58,8 +58,8 @@ Public Class JobTests
             obj.Field("NAME") = "N2"
             Assert.True(obj.IsValid)
             Assert.False(obj.Update())
-            Assert.False(obj.IsValid)
             Assert.Contains("CODE = 'C1'", ErrorOf(obj))
+            Assert.False(obj.IsValid)
             Assert.Equal(1, s.Open(type).Count)
         Next
     End Sub
@@ -100,8 +100,8 @@ Public Class JobTests
             Dim first = s.Add(type & "Cat", "CODE", "K1", "CATEGORY", "Colour")
             Dim second = s.Add(type & "Cat", "CODE", "K2", "CATEGORY", "Colour")
             Assert.True(s.Open(type & "Cat", "ID=" & first).IsValid)
-            s.Add(type & "CatRel", "ID" & type, 1, "ID" & type & "Cat", first)
-            s.Add(type & "CatRel", "ID" & type, 1, "ID" & type & "Cat", second)
+            s.Add(type & "CatRel", "ID" & type, 7, "ID" & type & "Cat", first)
+            s.Add(type & "CatRel", "ID" & type, 7, "ID" & type & "Cat", second)
             s.Add(type & "CatRel", "ID" & type, 2, "ID" & type & "Cat", first)
             Dim cat = s.Open(type & "Cat", "ID=" & first)
             Assert.False(cat.IsValid)
@@ -256,6 +256,9 @@ Public Class JobTests
         Assert.Null(ParamsValue(byFilter, "ReturnID"))
         Assert.Equal(3.0, CDbl(s.Read("GRArticle", filtered, "LASTCOST")))
         Assert.Equal(7.0, CDbl(s.Read("GRArticle", untouched, "LASTCOST")))
+
+        s.Add("SAF_USEROPTION", "USERID", 0, "OBJECTNAME", "GRArticle", "OPTIONNAME", "FindLastCostFilter", "VALUE", "GDocument.NoSuchColumn=1")
+        Assert.False(CBool(s.Open("GRArticle").Execute("FindLastCost", s.Params({listed}))))
     End Sub
 
     <Fact>

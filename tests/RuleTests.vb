@@ -25,7 +25,7 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Public Sub ValidationPassesAnEmptySetAndSkipsTheCategoryQueryForABlankCategory()
+    Public Sub ValidationPassesAnEmptySetAndSkipsTheCategoryQueryForABlankOrNullCategory()
         Dim s As New Store
         Assert.True(s.Open("GRProject").IsValid)
         Dim first = s.Add("GRArticleCat", "CODE", "K1")
@@ -34,6 +34,11 @@ Public Class RuleTests
             s.Add("GRArticleCatRel", "IDGRArticle", pair(0), "IDGRArticleCat", pair(1))
         Next
         Assert.True(s.Open("GRArticleCat", "ID=" & first).IsValid)
+        For Each type In {"GRArticleCat", "GRDepartmentCat", "GRProjectCat"}
+            Dim id = s.Add(type, "CODE", "K3")
+            s.Connect.ExecuteSQL("UPDATE " & type & " SET CATEGORY=NULL")
+            Assert.True(s.Open(type, "ID=" & id).IsValid)
+        Next
     End Sub
 
     <Fact>
