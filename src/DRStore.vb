@@ -25,7 +25,7 @@ Public Class DRStore
             ' mData's own validation runs first. Its error text is copied so that reading
             ' ErrorDescription from this object returns it.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription)
                 Return False
             End If
             ' With no current record there is nothing to check, so the object counts as valid.
@@ -276,10 +276,10 @@ Public Class DRStore
             ' leaves nothing half-written. The TS, SYS_FLAGS and code changes made above are
             ' dropped with it.
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeInitialised) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
             ' The message goes into mData's attributes and this object's, where the caller of
             ' Update can read it.
-            mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeErrorDescription) = tmpStr
+            mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = tmpStr
             mErrorDescription = tmpStr
             Return False
         End If
@@ -363,7 +363,7 @@ Public Class DRStore
                 ' "B.C" on to link A. The part before the dot must name a link field, or the
                 ' conversion to ISAFObject fails.
                 If InStr(1, pIndex, ".") > 0 Then
-                    mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeParams) = True
+                    mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
                     Dim tmpInd As Integer = InStr(1, pIndex, ".")
                     Dim tmpOb As ISAFObject = mData.Field(Left(pIndex, tmpInd - 1))
                     tmpOb.Field(Mid(pIndex, tmpInd + 1)) = Value
@@ -425,7 +425,7 @@ Public Class DRStore
     Private Property ISAFObject_Attributes(ByVal index As SAFTypeLibNET.ISAFObjectAttributeEnum) As Object Implements SAFTypeLibNET.ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.ISAFObjectAttributeDefaultIndexes
+                Case ISAFObjectAttributeEnum.saIndexes
                     ' These index definitions must stay in step with the IndexType settings in
                     ' InitFields. DXCODE and CODE are unique and IDGRCOMPANY is a plain index.
                     Dim params As SAFParamsTypeLib.ISAFParams = mSAFConnect.Parent.newISAFParams
@@ -437,7 +437,7 @@ Public Class DRStore
                     ParamsValue(params, "U_DRStore_CODE", "Field_1") = "CODE"
                     ParamsValue(params, "I_DRStore_IDGRCOMPANY", "Field_1") = "IDGRCOMPANY"
                     Return params
-                Case ISAFObjectAttributeEnum.ISAFObjectAttributeReferences
+                Case ISAFObjectAttributeEnum.saLinkedBOs
                     ' The references table has 83 rows, 0 to 82, and three columns: table name,
                     ' referring column, and a Boolean flag. The upper bound must be raised with
                     ' every added row, or the assignment throws IndexOutOfRangeException. A table
@@ -776,13 +776,13 @@ Public Class DRStore
                     params(82, 2) = True
 
                     Return params
-                Case ISAFObjectAttributeEnum.ISAFObjectAttributeErrorDescription
+                Case ISAFObjectAttributeEnum.saErrorDescription
                     Return mErrorDescription
-                Case ISAFObjectAttributeEnum.ISAFObjectAttributeisBinary
+                Case ISAFObjectAttributeEnum.saDoBeginTrans
                     Return False
-                Case ISAFObjectAttributeEnum.ISAFObjectAttributeNotPurgeable
+                Case ISAFObjectAttributeEnum.saIsTemplate
                     Return False
-                Case ISAFObjectAttributeEnum.ISAFObjectAttributeAutoDeffered
+                Case ISAFObjectAttributeEnum.saObjectClass
                     Return 39
             End Select
             ' Attributes not listed above come from mData.

@@ -26,7 +26,7 @@ Partial Public Class GRArticle
     Private ReadOnly Property ISAFObjectImpl_Valid() As Boolean Implements ISAFObject.IsValid
         Get
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ISAFObject_ValidationError)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription)
                 Return False
             End If
             If mData.EOF Then Return True
@@ -53,7 +53,7 @@ Partial Public Class GRArticle
                 mData.Field(pIndex) = value
               Else
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    mData.Attributes(ISAFObjectAttributeEnum.ISAFObject_LinkAttributes) = True
+                    mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
                     Dim ind As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim S As ISAFObject = mData.Field(Left(pIndex, ind - 1))
                     S.Field(Mid(pIndex, ind + 1)) = value
@@ -1040,8 +1040,8 @@ End Function
         Dim fields As String = CheckUniqueFields(mData)
         If fields <> "" Then
             ISAFObjectImpl_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.ISAFObject_Updated) = False
-            mData.Attributes(ISAFObjectAttributeEnum.ISAFObject_ValidationError) = fields
+            mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = fields
             mErrorDescription = fields
             Return False
         End If
@@ -1163,7 +1163,7 @@ End Function
     Private Property ISAFObjectImpl_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.ISAFObject_ClusteredIndex
+                Case ISAFObjectAttributeEnum.saIndexes
                     Dim S As ISAFParams = mSAFConnect.Parent.newISAFParams
                     ParamsValue(S, "Clustered") = "ID"
                     ParamsValue(S, "Primary") = "ID"
@@ -1181,7 +1181,7 @@ End Function
                     ParamsValue(S, "I_GRArticle_IDMASTERARTICLE", "Field_1") = "IDMASTERARTICLE"
                     ParamsValue(S, "I_GRArticle_IDSAFFILE", "Field_1") = "IDSAFFILE"
                     Return S
-                Case ISAFObjectAttributeEnum.ISAFObject_RefComponents
+                Case ISAFObjectAttributeEnum.saLinkedBOs
                     Dim S(,) As Object
                     ReDim S(86, 2)
                     S(0, 0) = "GRBarCode"
@@ -1446,13 +1446,13 @@ End Function
                     S(86, 1) = "IDGRARTICLE"
                     S(86, 2) = True
                     Return S
-                Case ISAFObjectAttributeEnum.ISAFObject_ValidationError
+                Case ISAFObjectAttributeEnum.saErrorDescription
                     Return mErrorDescription
-                Case ISAFObjectAttributeEnum.ISAFObject_UpdateUsesExecute
+                Case ISAFObjectAttributeEnum.saDoBeginTrans
                     Return False
-                Case ISAFObjectAttributeEnum.ISAFObject_IsExportable
+                Case ISAFObjectAttributeEnum.saIsTemplate
                     Return True
-                Case ISAFObjectAttributeEnum.ISAFObject_TXType
+                Case ISAFObjectAttributeEnum.saObjectClass
                     Return 35
                 Case Else
                     Return mData.Attributes(index)

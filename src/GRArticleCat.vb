@@ -23,7 +23,7 @@ Public Class GRArticleCat
             ' Errors reported by the wrapped object take priority, and its message is copied so
             ' that the ErrorMessage attribute returns it.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saAttributesErrorMessage)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription)
                 Return False
             End If
             ' An empty recordset passes, because there is no current row to check.
@@ -349,8 +349,8 @@ Public Class GRArticleCat
             ' Discards the pending edit. The message is then put into the wrapped object's
             ' attributes so that callers reading the error message see why the save failed.
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.saAttributesErrorHandled) = False
-            mData.Attributes(ISAFObjectAttributeEnum.saAttributesErrorMessage) = msg
+            mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = msg
             mErrorDescription = msg
             Return False
         End If
@@ -436,7 +436,7 @@ Public Class GRArticleCat
             ElseIf InStr(1, pIndex, ".") > 0 Then
                 ' Set before the write is forwarded, so the wrapped object knows a dotted
                 ' assignment is taking place.
-                mData.Attributes(ISAFObjectAttributeEnum.saAttributesFieldDot) = True
+                mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
                 Dim pos As Integer = InStr(1, pIndex, ".")
                 Dim data As ISAFObject = mData.Field(Left(pIndex, pos - 1))
                 data.Field(Mid(pIndex, pos + 1)) = Value
@@ -502,7 +502,7 @@ Public Class GRArticleCat
             Select Case index
                 ' The clustered and primary key is ID. DXCODE and CODE each get their own unique
                 ' index, which matches their saImportExportIndex fields.
-                Case ISAFObjectAttributeEnum.saAttributesClusteredIndex
+                Case ISAFObjectAttributeEnum.saIndexes
                     Dim params As ISAFParams
                     params = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(params, "Clustered") = "ID"
@@ -512,7 +512,7 @@ Public Class GRArticleCat
                     SAFServFunctions.ParamsValue(params, "U_GRArticleCat_CODE", "Unique") = True
                     SAFServFunctions.ParamsValue(params, "U_GRArticleCat_CODE", "Field_1") = "CODE"
                     Return params
-                Case ISAFObjectAttributeEnum.saAttributesForeignKey
+                Case ISAFObjectAttributeEnum.saLinkedBOs
                     Dim foreignKeys(,) As Object
                     ' The bounds are inclusive: 16 rows (0 to 15) by 3 columns. Adding a
                     ' referencing table requires raising the first bound as well as adding the
@@ -567,15 +567,15 @@ Public Class GRArticleCat
                     foreignKeys(15, 1) = "IDGRARTICLECAT"
                     foreignKeys(15, 2) = False
                     Return foreignKeys
-                Case ISAFObjectAttributeEnum.saAttributesErrorMessage
+                Case ISAFObjectAttributeEnum.saErrorDescription
                     ' Returns the message set by the last failed IsValid check or refused Update;
                     ' it is not cleared when a later check passes.
                     Return mErrorDescription
-                Case ISAFObjectAttributeEnum.saAttributesIsCloned
+                Case ISAFObjectAttributeEnum.saDoBeginTrans
                     Return False
-                Case ISAFObjectAttributeEnum.saAttributesIsSecurityClass
+                Case ISAFObjectAttributeEnum.saIsTemplate
                     Return False
-                Case ISAFObjectAttributeEnum.saAttributesComponent
+                Case ISAFObjectAttributeEnum.saObjectClass
                     Return 1910
                 Case Else
                     Return mData.Attributes(index)

@@ -29,7 +29,7 @@ Public Class GRArticlePriceCat
 		' ----------------------------------------------------------
 		Get
 			If Not (mData.IsValid) Then
-				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAF_OA_ErrorDescription))
+				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription))
 				Return False
 			End If
 
@@ -253,8 +253,8 @@ Public Class GRArticlePriceCat
 		' message is stored on mData, and nothing is written.
 		If Not rs = "" Then
 			ISAFObject_CancelUpdate()
-			mData.Attributes(ISAFObjectAttributeEnum.SAF_OA_MODIFY) = False
-			mData.Attributes(ISAFObjectAttributeEnum.SAF_OA_ErrorDescription) = rs
+			mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
+			mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = rs
 			mErrorDescription = rs
 			Return False
 		End If
@@ -341,7 +341,7 @@ Public Class GRArticlePriceCat
 				' dot. For example, "GRPRICELIST.NAME" sets NAME on the GRPRICELIST object, and
 				' any further dots are passed down to it.
 				If InStr(1, pIndex, ".") > 0 Then
-					mData.Attributes(ISAFObjectAttributeEnum.SAF_OA_SUBOBJECTMODIFY) = True
+					mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
 					Dim nPos As Integer = InStr(1, pIndex, ".")
 					Dim obj As ISAFObject = mData.Field(Left(pIndex, nPos - 1))
 					obj.Field(Mid(pIndex, nPos + 1)) = value
@@ -403,7 +403,7 @@ Public Class GRArticlePriceCat
 	Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
 		Get
 			Select Case index
-				Case ISAFObjectAttributeEnum.SAF_OA_INDEXINFO
+				Case ISAFObjectAttributeEnum.saIndexes
 					' These unique indexes on DXCODE and CODE match the secondary index types
 					' declared in InitFields, so change both places together.
 					Dim ix As ISAFParams = mSAFConnect.Parent.newISAFParams
@@ -415,7 +415,7 @@ Public Class GRArticlePriceCat
 					ParamsValue(ix, "U_GRArticlePriceCat_CODE", "Field_1") = "CODE"
 					ParamsValue(ix, "I_GRArticlePriceCat_IDGRPRICELIST", "Field_1") = "IDGRPRICELIST"
 					Return ix
-				Case ISAFObjectAttributeEnum.SAF_OA_BINDINGMEMBERS
+				Case ISAFObjectAttributeEnum.saLinkedBOs
 					' Two rows of three columns each, holding the member object name, its link
 					' field and a flag, passed on as is.
 					Dim bd(1, 2) As Object
@@ -426,13 +426,13 @@ Public Class GRArticlePriceCat
 					bd(1, 1) = "IDGRARTICLEPRICECAT"
 					bd(1, 2) = False
 					Return bd
-				Case ISAFObjectAttributeEnum.SAF_OA_ErrorDescription
+				Case ISAFObjectAttributeEnum.saErrorDescription
 					Return mErrorDescription
-				Case ISAFObjectAttributeEnum.SAF_OA_REFLECT
+				Case ISAFObjectAttributeEnum.saDoBeginTrans
 					Return False
-				Case ISAFObjectAttributeEnum.SAF_OA_PERSISTENT
+				Case ISAFObjectAttributeEnum.saIsTemplate
 					Return False
-				Case ISAFObjectAttributeEnum.SAF_OA_SERVERPREFIX
+				Case ISAFObjectAttributeEnum.saObjectClass
 					Return 3029
 				Case Else
 					Return mData.Attributes(index)

@@ -28,12 +28,12 @@ Public Class GRBarCode
 
 	''' <summary>
 	''' The inner object's own check runs first, and its message is copied so the Attributes getter
-	''' can report it as xETErrorDescription.
+	''' can report it as saErrorDescription.
 	''' </summary>
 	Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
 		Get
 			If Not mData.IsValid Then
-				mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.xETErrorDescription)
+				mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription)
 				Return False
 			End If
 
@@ -261,8 +261,8 @@ Public Class GRBarCode
 		Dim mErrMsg As String = CheckUniqueFields(mData)
 		If mErrMsg <> "" Then
 			ISAFObject_CancelUpdate()
-			mData.Attributes(ISAFObjectAttributeEnum.xETSuccessfulOperation) = False
-			mData.Attributes(ISAFObjectAttributeEnum.xETErrorDescription) = mErrMsg
+			mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
+			mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = mErrMsg
 			mErrorDescription = mErrMsg
 			Return False
 		End If
@@ -343,7 +343,7 @@ Public Class GRBarCode
 			If IsReference(value) AndAlso Not TypeOf (value) Is String Then
 				mData.Field(pIndex) = value
 			ElseIf InStr(1, pIndex, ".", vbBinaryCompare) > 0 Then
-				mData.Attributes(ISAFObjectAttributeEnum.xETActiveField) = True
+				mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
 				Dim ipos As Integer = InStr(1, pIndex, ".", vbBinaryCompare)
 				Dim ofield As ISAFObject = mData.Field(Left(pIndex, ipos - 1))
 				ofield.Field(Mid(pIndex, ipos + 1)) = value
@@ -406,7 +406,7 @@ Public Class GRBarCode
 			Select Case index
 				' CODE and DXCODE get unique indexes, NAME gets a non-unique one, and rows are
 				' clustered by IDGRArticle.
-				Case ISAFObjectAttributeEnum.xOAClusteredFields
+				Case ISAFObjectAttributeEnum.saIndexes
 					Dim params As ISAFParams = mSAFConnect.Parent.newISAFParams
 					ParamsValue(params, "Clustered") = "IDGRArticle"
 					ParamsValue(params, "Primary") = "ID"
@@ -416,7 +416,7 @@ Public Class GRBarCode
 					ParamsValue(params, "U_GRBarCode_CODE", "Unique") = True
 					ParamsValue(params, "U_GRBarCode_CODE", "Field_1") = "CODE"
 					Return params
-				Case ISAFObjectAttributeEnum.xOAChildLinks
+				Case ISAFObjectAttributeEnum.saLinkedBOs
 					' Bounds are inclusive, so this gives 8 rows of 3 columns: the child object,
 					' its column pointing to this record, and a flag.
 					Dim mObjects(7, 2)
@@ -445,13 +445,13 @@ Public Class GRBarCode
 					mObjects(7, 1) = "IDGRBARCODE"
 					mObjects(7, 2) = True
 					Return mObjects
-				Case ISAFObjectAttributeEnum.xETErrorDescription
+				Case ISAFObjectAttributeEnum.saErrorDescription
 					Return mErrorDescription
-				Case ISAFObjectAttributeEnum.xOATriggersLock
+				Case ISAFObjectAttributeEnum.saDoBeginTrans
 					Return False
-				Case ISAFObjectAttributeEnum.xOARelationshipsTransactions
+				Case ISAFObjectAttributeEnum.saIsTemplate
 					Return False
-				Case ISAFObjectAttributeEnum.xOAPERights
+				Case ISAFObjectAttributeEnum.saObjectClass
 					Return 3016
 				Case Else
 					Return mData.Attributes(index)

@@ -63,7 +63,7 @@ Public Class GRCPriceList
 
             ' The inner object's own validation comes first and supplies the error text.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ERROR_DESCRIPTION)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription)
                 Return False
             End If
 
@@ -205,7 +205,7 @@ Public Class GRCPriceList
             .Attributes(ISAFFieldAttributeEnum.NOT_NULL) = True
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
             ' CODE and DXCODE each have a unique index. These match the U_ entries reported under
-            ' INDEXES.
+            ' saIndexes.
             .IndexType = IndexTypeEnum.UNIQUE_INDEX
         End With
         localFields.Add(myField)
@@ -413,8 +413,8 @@ Public Class GRCPriceList
         Dim uniqueField As String = SAFServFunctions.CheckUniqueFields(mData)
         If uniqueField <> "" Then
             Call ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.SERVER_ERROR) = False
-            mData.Attributes(ISAFObjectAttributeEnum.ERROR_DESCRIPTION) = uniqueField
+            mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = uniqueField
             mErrorDescription = uniqueField
             Return False
         Else
@@ -501,11 +501,11 @@ Public Class GRCPriceList
             If IsReference(Value) AndAlso Not TypeOf (Value) Is String Then
                 mData.Field(pIndex) = Value
             Else
-                ' A dotted name such as "A.B" sets POINTER, then writes "B" on the object held in
+                ' A dotted name such as "A.B" sets saQueryUpdate, then writes "B" on the object held in
                 ' field "A". Only the first dot splits the name, so later dots pass to the
                 ' sub-object.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    mData.Attributes(ISAFObjectAttributeEnum.POINTER) = True
+                    mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
                     Dim i As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim tr As ISAFObject = mData.Field(Left$(pIndex, i - 1))
                     tr.Field(Mid$(pIndex, i + 1)) = Value
@@ -568,7 +568,7 @@ Public Class GRCPriceList
         Get
             ' These index names match the fields given UNIQUE_INDEX or DUP_INDEX in InitFields, so
             ' the two must be kept in step.
-            If index = ISAFObjectAttributeEnum.INDEXES Then
+            If index = ISAFObjectAttributeEnum.saIndexes Then
                 Dim myParams As ISAFParams = mSAFConnect.Parent.newISAFParams
                 SAFServFunctions.ParamsValue(myParams, "Clustered") = "ID"
                 SAFServFunctions.ParamsValue(myParams, "Primary") = "ID"
@@ -581,7 +581,7 @@ Public Class GRCPriceList
                 Return myParams
             End If
 
-            If index = ISAFObjectAttributeEnum.DEPENDENCIES Then
+            If index = ISAFObjectAttributeEnum.saLinkedBOs Then
                 ' Each of the 7 rows holds table, column and a flag. The flag is False for the two
                 ' child tables that InitFields marks LINK_OWNER and True for document tables.
                 Dim myArray(6, 2) As Object
@@ -595,19 +595,19 @@ Public Class GRCPriceList
                 Return myArray
             End If
 
-            If index = ISAFObjectAttributeEnum.ERROR_DESCRIPTION Then
+            If index = ISAFObjectAttributeEnum.saErrorDescription Then
                 Return mErrorDescription
             End If
 
-            If index = ISAFObjectAttributeEnum.IS_READ_ONLY Then
+            If index = ISAFObjectAttributeEnum.saDoBeginTrans Then
                 Return False
             End If
 
-            If index = ISAFObjectAttributeEnum.LOCK_ACTIONS Then
+            If index = ISAFObjectAttributeEnum.saIsTemplate Then
                 Return False
             End If
 
-            If index = ISAFObjectAttributeEnum.NAME_RES_ID Then
+            If index = ISAFObjectAttributeEnum.saObjectClass Then
                 Return 3109
             End If
 

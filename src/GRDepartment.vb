@@ -25,9 +25,9 @@ Public Class GRDepartment
     Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             ' Errors from the generic object take precedence, and their text is copied so that
-            ' SAFLastError on this object returns it.
+            ' saErrorDescription on this object returns it.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFLastError)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription)
                 Return False
             End If
 
@@ -329,10 +329,10 @@ Public Class GRDepartment
         If strMsg <> "" Then
             CancelUpdate()
             ' The error is stored after CancelUpdate, so callers read this message through
-            ' SAFLastError.
-            mData.Attributes(ISAFObjectAttributeEnum.SAFLastError) = strMsg
+            ' saErrorDescription.
+            mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = strMsg
             mErrorDescription = strMsg
-            mData.Attributes(ISAFObjectAttributeEnum.SAFForceUpdate) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
             Return False
         End If
         Dim res As Boolean = mData.Update()
@@ -416,7 +416,7 @@ Public Class GRDepartment
                 ' only, so "A.B.C" passes "B.C" on.
                 If InStr(1, pIndex, ".") > 0 Then
                     ' This attribute is switched on before the nested assignment.
-                    mData.Attributes(ISAFObjectAttributeEnum.SAFExtendedProperty) = True
+                    mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
                     Dim aux As Integer = InStr(1, pIndex, ".")
                     CType(mData.Field(Left(pIndex, aux - 1)), ISAFObject).Field(Mid(pIndex, aux + 1)) = Value
                 Else
@@ -479,7 +479,7 @@ Public Class GRDepartment
             Select Case index
                 ' Index design: ID is the clustered primary key, DXCODE and CODE each get a unique
                 ' index, and NAME gets an index without the Unique flag.
-                Case ISAFObjectAttributeEnum.SAFPhysicalDesign
+                Case ISAFObjectAttributeEnum.saIndexes
                     Dim physical As ISAFParams = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(physical, "Clustered") = "ID" 'NO_TRANSLATE
                     SAFServFunctions.ParamsValue(physical, "Primary") = "ID" 'NO_TRANSLATE
@@ -489,7 +489,7 @@ Public Class GRDepartment
                     SAFServFunctions.ParamsValue(physical, "U_GRDepartment_CODE", "Unique") = True 'NO_TRANSLATE
                     SAFServFunctions.ParamsValue(physical, "U_GRDepartment_CODE", "Field_1") = "CODE" 'NO_TRANSLATE
                     Return physical
-                Case ISAFObjectAttributeEnum.SAFDependencies
+                Case ISAFObjectAttributeEnum.saLinkedBOs
                     ' One row per table and referencing column, as {table, column, flag}. A table
                     ' with debit/credit or sender/receiver columns appears once per column.
                     Dim links(,) As Object = { _
@@ -552,13 +552,13 @@ Public Class GRDepartment
                     Return links
                 ' Returns this object's own message, which is set by IsValid and by a refused
                 ' Update.
-                Case ISAFObjectAttributeEnum.SAFLastError
+                Case ISAFObjectAttributeEnum.saErrorDescription
                     Return mErrorDescription
-                Case ISAFObjectAttributeEnum.SAFIsLocked
+                Case ISAFObjectAttributeEnum.saDoBeginTrans
                     Return False
-                Case ISAFObjectAttributeEnum.SAFHasLOB
+                Case ISAFObjectAttributeEnum.saIsTemplate
                     Return False
-                Case ISAFObjectAttributeEnum.SAFOperationsEnabled
+                Case ISAFObjectAttributeEnum.saObjectClass
                     Return 25
                 Case Else
                     Return mData.Attributes(index)

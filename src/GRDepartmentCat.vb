@@ -34,9 +34,9 @@ Public Class GRDepartmentCat
         Get
             'Default
             If Not mData.IsValid Then
-                ' The description is copied because reading sysOBJDescription on this object
+                ' The description is copied because reading saErrorDescription on this object
                 ' returns mErrorDescription, not the data object's text.
-                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.sysOBJDescription))
+                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription))
                 IsValid = False
                 Exit Property
             End If
@@ -218,7 +218,7 @@ Public Class GRDepartmentCat
                 .Attributes(ISAFFieldAttributeEnum.sysFLDINDEXABLE) = True
                 .Attributes(ISAFFieldAttributeEnum.sysFLDBROWSABLE) = True
                 ' DXCODE and CODE are unique regardless of case, matching the unique indexes given
-                ' under sysOBJClustered.
+                ' under saIndexes.
                 .IndexType = IndexTypeEnum.sysINDEXTYPEUNIQUENOCASE
             End With
             .Add(newField)
@@ -307,8 +307,8 @@ Public Class GRDepartmentCat
             ' On a unique-field clash the pending edit is cancelled, special update is switched
             ' off, and the message is left on the data object before returning False.
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.sysOBJSPECIALUPDATE) = False
-            mData.Attributes(ISAFObjectAttributeEnum.sysOBJDescription) = s
+            mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = s
             mErrorDescription = s
             ISAFObject_Update = False
             Exit Function
@@ -382,7 +382,7 @@ Public Class GRDepartmentCat
     ''' <summary>
     ''' Object values other than strings are passed as references. A dotted name such as
     ''' "Link.Field" is split at the first dot, so "A.B.C" sets field "B.C" on sub-object A, with
-    ''' sysOBJGetDOC turned on first. Plain values are set as values.
+    ''' saQueryUpdate turned on first. Plain values are set as values.
     ''' </summary>
     Private Property ISAFObject_Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
     Get
@@ -392,7 +392,7 @@ Public Class GRDepartmentCat
         If IsReference(Value) AndAlso Not (TypeOf Value Is String) Then
             mData.Field(pIndex) = Value
         ElseIf InStr(1, pIndex, ".") > 0 Then
-            mData.Attributes(ISAFObjectAttributeEnum.sysOBJGetDOC) = True
+            mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
 
             Dim p As Integer
             Dim pObject As ISAFObject
@@ -459,7 +459,7 @@ Public Class GRDepartmentCat
         Select Case index
             ' Describes the table's indexes: clustered and primary on ID, NAME, and unique indexes
             ' on DXCODE and CODE.
-            Case ISAFObjectAttributeEnum.sysOBJClustered
+            Case ISAFObjectAttributeEnum.saIndexes
                 Dim param As ISAFParams
                 param = mSAFConnect.Parent.newISAFParams
                 ServFunctions.SAFServFunctions.ParamsValue(param, "Clustered") = "ID"
@@ -471,7 +471,7 @@ Public Class GRDepartmentCat
                 ServFunctions.SAFServFunctions.ParamsValue(param, "U_GRDepartmentCat_CODE", "Field_1") = "CODE"
                 Return param
             'Relationships for Cascade Delete
-            Case ISAFObjectAttributeEnum.sysOBJHasRelationships
+            Case ISAFObjectAttributeEnum.saLinkedBOs
                 'Cascade(0,0) sub object (String)
                 'Cascade(0,1) field for reference (String)
                 'Cascade(0,2) true or false depending if you want or not to the system to check if the cascade
@@ -503,13 +503,13 @@ Public Class GRDepartmentCat
                 Cascade(6, 2) = False
                 Return Cascade
             ' Only IsValid and a refused Update set this text. Until then, it is empty.
-            Case ISAFObjectAttributeEnum.sysOBJDescription
+            Case ISAFObjectAttributeEnum.saErrorDescription
                 Return mErrorDescription
-            Case ISAFObjectAttributeEnum.sysOBJREADONLY
+            Case ISAFObjectAttributeEnum.saDoBeginTrans
                 Return False
-            Case ISAFObjectAttributeEnum.sysOBJGetDCO
+            Case ISAFObjectAttributeEnum.saIsTemplate
                 Return False
-            Case ISAFObjectAttributeEnum.sysOBJClusteredFlags
+            Case ISAFObjectAttributeEnum.saObjectClass
                 Return 3031
             Case Else
                 ISAFObject_Attributes = mData.Attributes(index)

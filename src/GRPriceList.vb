@@ -44,7 +44,7 @@ Partial Public Class GRPriceList
         ' With fewer than three accounting years dDat keeps the Date default, which is earlier
         ' than this, and nothing is cleared.
         If dDat > CDate("1/1/1900") Then
-            ' Only these nine tables are touched. The other tables listed under SAFDependents keep
+            ' Only these nine tables are touched. The other tables listed under saLinkedBOs keep
             ' their references to this list.
             mSAFConnect.ExecuteSQL("UPDATE L SET IDGRPriceList=NULL from L_SDOrder L, GDocument D WHERE D.ID=L.IDRef AND L.IDGRPriceList=" & CInt(mData.Field("ID")) & " AND D.DocDate<" & SQLDate(dDat), SQLExecuteEnum.SQLExecuteNoLog)
             mSAFConnect.ExecuteSQL("UPDATE L  SET IDGRPriceList=NULL from L_SDConsignmD L, GDocument D WHERE D.ID=L.IDRef AND L.IDGRPriceList=" & CInt(mData.Field("ID")) & " AND D.DocDate<" & SQLDate(dDat), SQLExecuteEnum.SQLExecuteNoLog)
@@ -61,9 +61,9 @@ Partial Public Class GRPriceList
     Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             If Not (mData.IsValid) Then
-                ' The inner object's message is copied so that SAFErrorDescription reports it from
+                ' The inner object's message is copied so that saErrorDescription reports it from
                 ' this class.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription)
                 Return False
             End If
             ' With no current row there is nothing to check, and the record passes.
@@ -473,12 +473,12 @@ Partial Public Class GRPriceList
 
         Dim strMsg As String
         ' Uniqueness is checked before the write. On a clash the edit is cancelled, the message is
-        ' left in SAFErrorDescription for the caller, and False is returned without writing.
+        ' left in saErrorDescription for the caller, and False is returned without writing.
         strMsg = SAFServFunctions.CheckUniqueFields(mData)
         If strMsg <> "" Then
             CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.SAFForceRequery) = False
-            mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription) = strMsg
+            mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = strMsg
             mErrorDescription = strMsg
             Return False
         End If
@@ -562,7 +562,7 @@ Partial Public Class GRPriceList
                 mData.Field(pIndex) = Value
             Else
                 If InStr(1, pIndex, ".") > 0 Then
-                    mData.Attributes(ISAFObjectAttributeEnum.SAFSuppressEvents) = True
+                    mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
                     Dim i As Integer
                     i = InStr(1, pIndex, ".")
                     Dim oData As SAFTypeLibNET.ISAFObject
@@ -628,7 +628,7 @@ Partial Public Class GRPriceList
             Select Case index
                 ' These index definitions mirror the IndexType settings in InitFields, so a change
                 ' to one needs the same change in the other.
-                Case ISAFObjectAttributeEnum.SAFStrucParams
+                Case ISAFObjectAttributeEnum.saIndexes
                     Dim oParams As ISAFParams
                     oParams = mSAFConnect.Parent.newISAFParams()
                     SAFServFunctions.ParamsValue(oParams, "Clustered") = "ID"
@@ -640,7 +640,7 @@ Partial Public Class GRPriceList
                     SAFServFunctions.ParamsValue(oParams, "U_GRPriceList_CODE", "Field_1") = "CODE"
                     SAFServFunctions.ParamsValue(oParams, "I_GRPriceList_IDFIRST", "Field_1") = "IDFIRST"
                     Return oParams
-                Case ISAFObjectAttributeEnum.SAFDependents
+                Case ISAFObjectAttributeEnum.saLinkedBOs
                     Dim dep(,) As Object
                     ' ReDim takes upper bounds, so this holds 27 rows of table, column and flag.
                     ' Adding a dependent means raising the first bound. GRCompanyPriceCat appears
@@ -728,13 +728,13 @@ Partial Public Class GRPriceList
                     dep(26, 1) = "IDBASEPRICELIST"
                     dep(26, 2) = True
                     Return dep
-                Case ISAFObjectAttributeEnum.SAFErrorDescription
+                Case ISAFObjectAttributeEnum.saErrorDescription
                     Return mErrorDescription
-                Case ISAFObjectAttributeEnum.SAFSubSet
+                Case ISAFObjectAttributeEnum.saDoBeginTrans
                     Return False
-                Case ISAFObjectAttributeEnum.SAFFreeLinkCreate
+                Case ISAFObjectAttributeEnum.saIsTemplate
                     Return False
-                Case ISAFObjectAttributeEnum.SAFMasterSet
+                Case ISAFObjectAttributeEnum.saObjectClass
                     Return 3035
                 Case Else
                     Return mData.Attributes(index)

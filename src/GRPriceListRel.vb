@@ -339,7 +339,7 @@ Public Class GRPriceListRel
             ElseIf InStr(1, pIndex, ".") > 0 Then
                 ' Member scan is switched on before the member object is read, and it stays on
                 ' afterwards. Nothing here switches it off.
-                mData.Attributes(ISAFObjectAttributeEnum.SYS_MEMBERSCAN) = True
+                mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
                 ' A dotted name splits at its first dot. For example, "GRUNIT.NAME" gives lPos 7,
                 ' member "GRUNIT" and field "NAME". Any later dots pass on to the member.
                 Dim lPos As Integer = InStr(1, pIndex, ".")
@@ -398,9 +398,9 @@ Public Class GRPriceListRel
             Dim b As Boolean
             b = mData.IsValid
             If Not b Then
-                ' The engine's validation text is kept so the SYS_VALIDATION attribute can return
+                ' The engine's validation text is kept so the saErrorDescription attribute can return
                 ' it. It stays until another failed check overwrites it.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SYS_VALIDATION)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription)
                 Return False
             ElseIf mData.EOF Then
                 Return True
@@ -426,7 +426,7 @@ Public Class GRPriceListRel
             Select Case index
                 ' These cases answer from this class without asking the engine. All other
                 ' attributes fall through to the engine.
-                Case ISAFObjectAttributeEnum.SYS_GETINSERTDEFAULTS
+                Case ISAFObjectAttributeEnum.saIndexes
                     Dim pm As ISAFParams
 
                     pm = mSAFConnect.Parent.newISAFParams
@@ -438,17 +438,17 @@ Public Class GRPriceListRel
                     SAFServFunctions.ParamsValue(pm, New String() {"I_GRPriceListRel_IDGRPRICELIST", "Field_1"}) = "IDGRPRICELIST"
 
                     Return pm
-                Case ISAFObjectAttributeEnum.SYS_READONLYMEMBERS
+                Case ISAFObjectAttributeEnum.saLinkedBOs
                     ' Each row gives a member name, its link field and a flag.
                     Return New Object(,) {{"GRPriceLQuantity", "IDGRPRICELISTREL", False}}
-                Case ISAFObjectAttributeEnum.SYS_VALIDATION
+                Case ISAFObjectAttributeEnum.saErrorDescription
                     Return mErrorDescription
-                Case ISAFObjectAttributeEnum.SYS_HASUNIQUEINDEX
+                Case ISAFObjectAttributeEnum.saDoBeginTrans
                     Return False
-                Case ISAFObjectAttributeEnum.SYS_QUERYLEVEL
+                Case ISAFObjectAttributeEnum.saIsTemplate
                     Return False
 
-                Case ISAFObjectAttributeEnum.SYS_LOCKTYPE
+                Case ISAFObjectAttributeEnum.saObjectClass
                     Return 3008
                 Case Else
                     Return mData.Attributes(index)

@@ -27,7 +27,7 @@ Public Class GRProjectCat
             If Not mData.IsValid Then
                 ' The error getter below returns only mErrorDescription, so the inner object's
                 ' message must be copied here or the caller would see an empty or stale text.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ATT_ERRORDESCRIPTION)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription)
                 ISAFObject_IsValid = False
             ElseIf mData.EOF Then
                 ' With no current record there is nothing to check, so an empty set counts as
@@ -308,8 +308,8 @@ Public Class GRProjectCat
         Dim strError As String = SAFServFunctions.CheckUniqueFields(mData)
         If strError <> "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.ATT_RECORDISDIRTY) = False
-            mData.Attributes(ISAFObjectAttributeEnum.ATT_ERRORDESCRIPTION) = strError
+            mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = strError
             mErrorDescription = strError
             Return False
         Else
@@ -420,7 +420,7 @@ Public Class GRProjectCat
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                 'Assignement done with the "dot" syntax (in VBScript)
-                mData.Attributes(ISAFObjectAttributeEnum.ATT_PROCESSING) = True
+                mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
                 ' Only the first dot splits the path. For example, "FIRST.Name" sets Name on the
                 ' object held in FIRST, and the processing flag is raised on this record first.
                 Dim i As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
@@ -500,7 +500,7 @@ Public Class GRProjectCat
             Select Case index
                 ' These index names and columns match the index settings in InitFields: NAME and
                 ' IDFIRST non-unique, DXCODE and CODE unique. Change both places together.
-                Case 55
+                Case ISAFObjectAttributeEnum.saIndexes
                     Dim params = mSAFConnect.Parent.newISAFParams()
                     SAFServFunctions.ParamsValue(params, "Clustered") = "ID"
                     SAFServFunctions.ParamsValue(params, "Primary") = "ID"
@@ -511,7 +511,7 @@ Public Class GRProjectCat
                     SAFServFunctions.ParamsValue(params, "U_GRProjectCat_CODE", "Field_1") = "CODE"
                     SAFServFunctions.ParamsValue(params, "I_GRProjectCat_IDFIRST", "Field_1") = "IDFIRST"
                     Return params
-                Case 39
+                Case ISAFObjectAttributeEnum.saLinkedBOs
                     ' The bounds are inclusive, giving 8 rows of 3 columns: table, referencing
                     ' column and a flag. Raise the first bound when adding a row.
                     Dim cascadeImplementedElements(7, 2)
@@ -542,16 +542,16 @@ Public Class GRProjectCat
                     cascadeImplementedElements(7, 2) = True
                     Return cascadeImplementedElements
 
-                Case ISAFObjectAttributeEnum.ATT_ERRORDESCRIPTION
+                Case ISAFObjectAttributeEnum.saErrorDescription
                     Return mErrorDescription
 
-                Case ISAFObjectAttributeEnum.ATT_LOCKED
+                Case ISAFObjectAttributeEnum.saDoBeginTrans
                     Return False
 
-                Case ISAFObjectAttributeEnum.ATT_CONTEXTMENU
+                Case ISAFObjectAttributeEnum.saIsTemplate
                     Return False
 
-                Case ISAFObjectAttributeEnum.ATT_OBJECTCLASS
+                Case ISAFObjectAttributeEnum.saObjectClass
                     Return 3044
 
                 Case Else

@@ -31,10 +31,10 @@ Public Class GRTax
     Private ReadOnly Property IsValid_ As Boolean Implements ISAFObject.IsValid
         Get
             If Not mData.IsValid Then
-                ' Attributes(sbiAttributeError) on this class returns mErrorDescription rather
+                ' Attributes(saErrorDescription) on this class returns mErrorDescription rather
                 ' than mData's error, so the inner message is copied here to make it visible to
                 ' callers.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.sbiAttributeError)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription)
                 Return False
             ElseIf mData.EOF Then
                 Return True
@@ -109,7 +109,7 @@ Public Class GRTax
     ''' <summary>
     ''' Builds the field list from scratch. Clear prevents duplicate fields if this runs again. The
     ''' index types set here must stay in line with the index list returned for
-    ''' sbiAttributeClusteredIndex.
+    ''' saIndexes.
     ''' </summary>
     Private Sub InitFields()
         Dim field As ISAFField
@@ -423,8 +423,8 @@ Public Class GRTax
         Dim ret As String = ServFunctions.SAFServFunctions.CheckUniqueFields(mData)
         If ret <> "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.sbiAttributeDeferred) = False
-            mData.Attributes(ISAFObjectAttributeEnum.sbiAttributeError) = ret
+            mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
+            mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = ret
             mErrorDescription = ret
             Return False
         End If
@@ -509,7 +509,7 @@ Public Class GRTax
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                 ' Set before the nested write goes through the linked object, not this record's
                 ' own fields.
-                mData.Attributes(ISAFObjectAttributeEnum.sbiAttributeNoIndex) = True
+                mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
                 Dim pos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 CType(mData.Field(Left(pIndex, pos - 1)), ISAFObject).Field(Mid(pIndex, pos + 1)) = Value
             Else
@@ -573,7 +573,7 @@ Public Class GRTax
     Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.sbiAttributeClusteredIndex
+                Case ISAFObjectAttributeEnum.saIndexes
                     ' Clustered and primary key is ID, with unique indexes on CODE and DXCODE and
                     ' non-unique ones on NAME and the three ID columns. This must agree with
                     ' IndexType in InitFields.
@@ -590,7 +590,7 @@ Public Class GRTax
                     ServFunctions.SAFServFunctions.ParamsValue(params, "I_GRTax_IDTAXCLASS", "Field_1") = "IDTAXCLASS"
                     ServFunctions.SAFServFunctions.ParamsValue(params, "I_GRTax_IDTAXACCOUNT", "Field_1") = "IDTAXACCOUNT"
                     Return params
-                Case ISAFObjectAttributeEnum.sbiAttributeDepends
+                Case ISAFObjectAttributeEnum.saLinkedBOs
                     ' The upper bounds are inclusive, so this holds 29 rows of object name, column
                     ' name and flag. Adding a row means raising 28. An object can appear more than
                     ' once when several of its columns refer to this tax, as GDDraftRow,
@@ -684,14 +684,14 @@ Public Class GRTax
                     res(28, 1) = "IDGRTAX"
                     res(28, 2) = True
                     Return res
-                Case ISAFObjectAttributeEnum.sbiAttributeError
+                Case ISAFObjectAttributeEnum.saErrorDescription
                     ' This holds the message set by IsValid or by a failed Update.
                     Return mErrorDescription
-                Case ISAFObjectAttributeEnum.sbiAttributeHasHistory
+                Case ISAFObjectAttributeEnum.saDoBeginTrans
                     Return False
-                Case ISAFObjectAttributeEnum.sbiAttributeReadOnly
+                Case ISAFObjectAttributeEnum.saIsTemplate
                     Return False
-                Case ISAFObjectAttributeEnum.sbiAttributeClassSecurityLevel
+                Case ISAFObjectAttributeEnum.saObjectClass
                     Return 43
                 Case Else
                     Return mData.Attributes(index)

@@ -38,7 +38,7 @@ Public Class GRUnit
             With mData
                 If Not .IsValid Then
                     ' The inner object's own error text is reused when its validation fails.
-                    mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrDescription)
+                    mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saErrorDescription)
                     Return False
                 End If
 
@@ -333,7 +333,7 @@ Public Class GRUnit
         Dim result As Boolean
         ' Read before mData.Update, so it reflects whether the record was new when this save
         ' began.
-        Dim WasInsert As Boolean = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrIsNewRecord)
+        Dim WasInsert As Boolean = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saIsNewRecord)
         Dim ReturnMessage As String
 
         'Update DXCODE
@@ -361,8 +361,8 @@ Public Class GRUnit
         ' the message is stored on the inner object. Nothing reaches mData.Update.
         If ReturnMessage <> "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrIsDirty) = False
-            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrDescription) = ReturnMessage
+            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saBufferUpdate) = False
+            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saErrorDescription) = ReturnMessage
             mErrorDescription = ReturnMessage
             Return False
         End If
@@ -452,7 +452,7 @@ Public Class GRUnit
                 ' names a linked object field here, and the rest is set on that object as it
                 ' stands.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrHasHierarchy) = True
+                    mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saQueryUpdate) = True
                     Dim posc As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim link As SAFTypeLibNET.ISAFObject = mData.Field(Left(pIndex, posc - 1))
                     link.Field(Mid(pIndex, posc + 1)) = value
@@ -518,7 +518,7 @@ Public Class GRUnit
                 ' These index definitions mirror InitFields: clustered and primary on ID, unique
                 ' on DXCODE and CODE, plain on NAME and IDFIRST. Keep both in step when fields
                 ' change.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrAggregateGUID
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saIndexes
                     Dim params As SAFParamsTypeLib.ISAFParams = mSAFConnect.Parent.newISAFParams
                     ServFunctions.SAFServFunctions.ParamsValue(params, "Clustered") = "ID"
                     ServFunctions.SAFServFunctions.ParamsValue(params, "Primary") = "ID"
@@ -530,7 +530,7 @@ Public Class GRUnit
                     ServFunctions.SAFServFunctions.ParamsValue(params, "I_GRUnit_IDFIRST", "Field_1") = "IDFIRST"
                     Return params
 
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrProtectionCategories
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saLinkedBOs
                     ' Bounds are inclusive: 34 rows (0 to 33) of table name, referencing field and
                     ' a flag. Adding an entry means raising the first bound. A table may appear
                     ' more than once when several of its fields refer to a unit. GRUnit itself is
@@ -572,19 +572,19 @@ Public Class GRUnit
                     pCases(33, 0) = "MRWorkCentreOp" : pCases(33, 1) = "IDSETUPUNIT" : pCases(33, 2) = True
                     Return pCases
 
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrDescription
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saErrorDescription
                     ' Returns the text set by IsValid or by a failed unique-field check.
                     Return mErrorDescription
 
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrAutoDelete
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saDoBeginTrans
                     ' Units are never deleted together with a referencing record.
                     Return False
 
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrCanAddNew
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saIsTemplate
                     ' New units cannot be added through this object.
                     Return False
 
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFAttrFieldIndex
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saObjectClass
                     Return 37
 
                 Case Else

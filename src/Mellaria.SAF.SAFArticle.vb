@@ -681,7 +681,7 @@ Public Class GRProject
                     Return False   ' TRUE for security beginTrans Mode
                 Case ISAFObjectAttributeEnum.saIsTemplate
                     Return False
-                Case ISAFObjectAttributeEnum.saDOBroadcast
+                Case ISAFObjectAttributeEnum.saObjectClass
                     Return 29
                 Case Else
                     Return mData.Attributes(index)

@@ -6,123 +6,20 @@ Namespace SAFTypeLibNET
     Public Enum ISAFObjectAttributeEnum
         ' index list (params)
         saIndexes = 55
-        ISAFObject_ClusteredIndex = 55
-        saAttributesClusteredIndex = 55
-        SAF_OA_INDEXINFO = 55
-        xOAClusteredFields = 55
-        INDEXES = 55
-        SAFPhysicalDesign = 55
-        sysOBJClustered = 55
-        SAFStrucParams = 55
-        SYS_GETINSERTDEFAULTS = 55
-        sbiAttributeClusteredIndex = 55
-        SAFAttrAggregateGUID = 55
-        ISAFObjectAttributeDefaultIndexes = 55
         ' dependents: rows {object, column, check-flag}
         saLinkedBOs = 39
-        ISAFObject_RefComponents = 39
-        saAttributesForeignKey = 39
-        SAF_OA_BINDINGMEMBERS = 39
-        xOAChildLinks = 39
-        DEPENDENCIES = 39
-        SAFDependencies = 39
-        sysOBJHasRelationships = 39
-        SAFDependents = 39
-        SYS_READONLYMEMBERS = 39
-        sbiAttributeDepends = 39
-        SAFAttrProtectionCategories = 39
-        ISAFObjectAttributeReferences = 39
-        ' error description
         saErrorDescription = 1
-        ISAFObject_ValidationError = 1
-        saAttributesErrorMessage = 1
-        SAF_OA_ErrorDescription = 1
-        xETErrorDescription = 1
-        ERROR_DESCRIPTION = 1
-        SAFLastError = 1
-        sysOBJDescription = 1
-        SAFErrorDescription = 1
-        SYS_VALIDATION = 1
-        ATT_ERRORDESCRIPTION = 1
-        sbiAttributeError = 1
-        SAFAttrDescription = 1
-        ISAFObjectAttributeErrorDescription = 1
-        ' first constant (False)
+        ' transaction mode, returned False
         saDoBeginTrans = 2
-        ISAFObject_UpdateUsesExecute = 2
-        saAttributesIsCloned = 2
-        SAF_OA_REFLECT = 2
-        xOATriggersLock = 2
-        IS_READ_ONLY = 2
-        SAFIsLocked = 2
-        sysOBJREADONLY = 2
-        SAFSubSet = 2
-        SYS_HASUNIQUEINDEX = 2
-        ATT_LOCKED = 2
-        sbiAttributeHasHistory = 2
-        SAFAttrAutoDelete = 2
-        ISAFObjectAttributeisBinary = 2
-        ' second constant
         saIsTemplate = 3
-        ISAFObject_IsExportable = 3
-        saAttributesIsSecurityClass = 3
-        SAF_OA_PERSISTENT = 3
-        xOARelationshipsTransactions = 3
-        LOCK_ACTIONS = 3
-        SAFHasLOB = 3
-        sysOBJGetDCO = 3
-        SAFFreeLinkCreate = 3
-        SYS_QUERYLEVEL = 3
-        ATT_CONTEXTMENU = 3
-        sbiAttributeReadOnly = 3
-        SAFAttrCanAddNew = 3
-        ISAFObjectAttributeNotPurgeable = 3
         ' class number
-        saDOBroadcast = 4
-        ISAFObject_TXType = 4
-        saAttributesComponent = 4
-        SAF_OA_SERVERPREFIX = 4
-        xOAPERights = 4
-        NAME_RES_ID = 4
-        SAFOperationsEnabled = 4
-        sysOBJClusteredFlags = 4
-        SAFMasterSet = 4
-        SYS_LOCKTYPE = 4
-        ATT_OBJECTCLASS = 4
-        sbiAttributeClassSecurityLevel = 4
-        SAFAttrFieldIndex = 4
-        ISAFObjectAttributeAutoDeffered = 4
+        saObjectClass = 4
         ' buffered update (set False on a rejected save)
         saBufferUpdate = 5
-        ISAFObject_Updated = 5
-        saAttributesErrorHandled = 5
-        SAF_OA_MODIFY = 5
-        xETSuccessfulOperation = 5
-        SERVER_ERROR = 5
-        SAFForceUpdate = 5
-        sysOBJSPECIALUPDATE = 5
-        SAFForceRequery = 5
-        ATT_RECORDISDIRTY = 5
-        sbiAttributeDeferred = 5
-        SAFAttrIsDirty = 5
-        ISAFObjectAttributeInitialised = 5
         ' update linked objects too (set True before a dotted Field set)
         saQueryUpdate = 6
-        ISAFObject_LinkAttributes = 6
-        saAttributesFieldDot = 6
-        SAF_OA_SUBOBJECTMODIFY = 6
-        xETActiveField = 6
-        POINTER = 6
-        SAFExtendedProperty = 6
-        sysOBJGetDOC = 6
-        SAFSuppressEvents = 6
-        SYS_MEMBERSCAN = 6
-        ATT_PROCESSING = 6
-        sbiAttributeNoIndex = 6
-        SAFAttrHasHierarchy = 6
-        ISAFObjectAttributeParams = 6
         ' current row is new
-        SAFAttrIsNewRecord = 7
+        saIsNewRecord = 7
     End Enum
 
     Public Enum SAFDataType

@@ -429,7 +429,7 @@ Namespace SAFTypeLibNET
         ''' </summary>
         Public Property Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
             Get
-                If index = ISAFObjectAttributeEnum.SAFAttrIsNewRecord Then Return Not EOF AndAlso Not BOF AndAlso mRows(mPos).IsNew
+                If index = ISAFObjectAttributeEnum.saIsNewRecord Then Return Not EOF AndAlso Not BOF AndAlso mRows(mPos).IsNew
                 Return mAttributes.GetValueOrDefault(index, If(index = ISAFObjectAttributeEnum.saErrorDescription, "", Nothing))
             End Get
             Set(ByVal value As Object)
