@@ -111,7 +111,7 @@ Public Class DRStore
             With newField
                 ' ID carries the clustered index, matching the "Clustered" and "Primary" entries
                 ' in the default index list.
-                .Name = "ID" : .FType = SAFDataType.SAFInteger : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeUnique) = True : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeIndex) = True : .IndexType = IndexTypeEnum.IndexTypeClustered
+                .Name = "ID" : .FType = SAFDataType.SAFInteger : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeUnique) = True : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeIndex) = True : .IndexType = IndexTypeEnum.SAFPrimaryIndex
             End With
             .Add(newField)
             newField = .newField
@@ -149,12 +149,12 @@ Public Class DRStore
             With newField
                 ' DXCODE and CODE are unique. Update fills DXCODE when empty, so an empty value is
                 ' never what gets checked.
-                .Name = "DXCODE" : .FType = SAFDataType.SAFChar : .Size = 127 : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeVirtual) = True : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeUTF8) = True : .IndexType = IndexTypeEnum.IndexTypeUnique
+                .Name = "DXCODE" : .FType = SAFDataType.SAFChar : .Size = 127 : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeVirtual) = True : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeUTF8) = True : .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(newField)
             newField = .newField
             With newField
-                .Name = "CODE" : .FType = SAFDataType.SAFChar : .Size = 127 : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeVirtual) = True : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeUTF8) = True : .IndexType = IndexTypeEnum.IndexTypeUnique
+                .Name = "CODE" : .FType = SAFDataType.SAFChar : .Size = 127 : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeVirtual) = True : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeUTF8) = True : .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(newField)
 
@@ -170,7 +170,7 @@ Public Class DRStore
             .Add(newField)
             newField = .newField
             With newField
-                .Name = "IDGRCOMPANY" : .FType = SAFDataType.SAFInteger : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeIndex) = True : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeCached) = True : .IndexType = IndexTypeEnum.IndexTypeIndex
+                .Name = "IDGRCOMPANY" : .FType = SAFDataType.SAFInteger : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeIndex) = True : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeCached) = True : .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With
             .Add(newField)
 

@@ -247,7 +247,7 @@ End Function
                 .FType = SAFDataType_Integer
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Key) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
-                .IndexType = IndexTypeEnum.IndexClustered
+                .IndexType = IndexTypeEnum.SAFPrimaryIndex
             End With : .Add(fld)
 
             fld = .newField : With fld
@@ -298,7 +298,7 @@ End Function
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Searchable) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
-                .IndexType = IndexTypeEnum.IndexUnique
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With : .Add(fld)
 
             fld = .newField : With fld
@@ -353,7 +353,7 @@ End Function
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Searchable) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
-                .IndexType = IndexTypeEnum.IndexUnique
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With : .Add(fld)
 
             fld = .newField : With fld
@@ -469,7 +469,7 @@ End Function
                 .FType = SAFDataType_Integer
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
-                .IndexType = IndexTypeEnum.IndexNonClustered
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With : .Add(fld)
 
             fld = .newField : With fld
@@ -477,7 +477,7 @@ End Function
                 .FType = SAFDataType_Integer
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
-                .IndexType = IndexTypeEnum.IndexNonClustered
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With : .Add(fld)
 
             fld = .newField : With fld
@@ -485,7 +485,7 @@ End Function
                 .FType = SAFDataType_Integer
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
-                .IndexType = IndexTypeEnum.IndexNonClustered
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With : .Add(fld)
 
             fld = .newField : With fld
@@ -493,7 +493,7 @@ End Function
                 .FType = SAFDataType_Integer
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
-                .IndexType = IndexTypeEnum.IndexNonClustered
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With : .Add(fld)
 
             fld = .newField : With fld
@@ -501,7 +501,7 @@ End Function
                 .FType = SAFDataType_Integer
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
-                .IndexType = IndexTypeEnum.IndexNonClustered
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With : .Add(fld)
 
             fld = .newField : With fld
@@ -509,7 +509,7 @@ End Function
                 .FType = SAFDataType_Integer
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
-                .IndexType = IndexTypeEnum.IndexNonClustered
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With : .Add(fld)
 
             fld = .newField : With fld
@@ -517,7 +517,7 @@ End Function
                 .FType = SAFDataType_Integer
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
-                .IndexType = IndexTypeEnum.IndexNonClustered
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With : .Add(fld)
 
             fld = .newField : With fld
@@ -525,7 +525,7 @@ End Function
                 .FType = SAFDataType_Integer
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
-                .IndexType = IndexTypeEnum.IndexNonClustered
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With : .Add(fld)
 
             fld = .newField : With fld
@@ -547,7 +547,7 @@ End Function
                 .FType = SAFDataType_Integer
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
-                .IndexType = IndexTypeEnum.IndexNonClustered
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With : .Add(fld)
 
             fld = .newField : With fld

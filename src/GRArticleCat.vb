@@ -145,7 +145,7 @@ Public Class GRArticleCat
                 .FType = SAFDataType.saInteger
                 .Attributes(ISAFFieldAttributeEnum.saFldInsert) = True
                 .Attributes(ISAFFieldAttributeEnum.saFldUpdate) = True
-                .IndexType = IndexTypeEnum.saSysIndex
+                .IndexType = IndexTypeEnum.SAFPrimaryIndex
             End With
             .Add(F)
             F = .newField
@@ -266,7 +266,7 @@ Public Class GRArticleCat
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
-                .IndexType = IndexTypeEnum.saImportExportIndex
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(F)
             F = .newField
@@ -276,7 +276,7 @@ Public Class GRArticleCat
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
-                .IndexType = IndexTypeEnum.saImportExportIndex
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(F)
             F = .newField
@@ -501,7 +501,7 @@ Public Class GRArticleCat
         Get
             Select Case index
                 ' The clustered and primary key is ID. DXCODE and CODE each get their own unique
-                ' index, which matches their saImportExportIndex fields.
+                ' index, which matches their SAFUniqueIndex fields.
                 Case ISAFObjectAttributeEnum.saIndexes
                     Dim params As ISAFParams
                     params = mSAFConnect.Parent.newISAFParams

@@ -77,7 +77,7 @@ Public Class GRArticlePriceCat
 				.FType = SAFDataType.SDT_INT
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_PRIMARYKEY) = True
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_COMMONREADONLY) = True
-				.IndexType = IndexTypeEnum.SAF_IX_PRIMARY
+				.IndexType = IndexTypeEnum.SAFPrimaryIndex
 			End With
 			.Add(fld)
 
@@ -128,7 +128,7 @@ Public Class GRArticlePriceCat
 				.Size = 127
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_LOCALIZEDREQUEST) = True
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_DEFAULT) = True
-				.IndexType = IndexTypeEnum.SAF_IX_SECONDARY
+				.IndexType = IndexTypeEnum.SAFUniqueIndex
 			End With
 			.Add(fld)
 			
@@ -140,7 +140,7 @@ Public Class GRArticlePriceCat
 				.Size = 127
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_LOCALIZEDREQUEST) = True
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_DEFAULT) = True
-				.IndexType = IndexTypeEnum.SAF_IX_SECONDARY
+				.IndexType = IndexTypeEnum.SAFUniqueIndex
 			End With
 			.Add(fld)
 
@@ -152,7 +152,7 @@ Public Class GRArticlePriceCat
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_COMMONREADONLY) = True
 				' Every record needs a price list, and general edits cannot change it.
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_MANDATORY) = True
-				.IndexType = IndexTypeEnum.SAF_IX_RELATION
+				.IndexType = IndexTypeEnum.SAFNonUniqueIndex
 			End With
 			.Add(fld)
 
@@ -404,7 +404,7 @@ Public Class GRArticlePriceCat
 		Get
 			Select Case index
 				Case ISAFObjectAttributeEnum.saIndexes
-					' These unique indexes on DXCODE and CODE match the secondary index types
+					' These unique indexes on DXCODE and CODE match the SAFUniqueIndex types
 					' declared in InitFields, so change both places together.
 					Dim ix As ISAFParams = mSAFConnect.Parent.newISAFParams
 					ParamsValue(ix, "Clustered") = "ID"

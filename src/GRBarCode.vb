@@ -112,7 +112,7 @@ Public Class GRBarCode
 			.FType = SAFDataType.xSDTInteger
 			.Attributes(ISAFFieldAttributeEnum.xETAutoIncrement) = True
 			.Attributes(ISAFFieldAttributeEnum.xETHidden) = True
-			.IndexType = IndexTypeEnum.xSAFITNoDuplicate
+			.IndexType = IndexTypeEnum.SAFPrimaryIndex
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
@@ -144,7 +144,7 @@ Public Class GRBarCode
 			.Size = 127
 			.Attributes(ISAFFieldAttributeEnum.xETMandatory) = True
 			.Attributes(ISAFFieldAttributeEnum.xETNoEditable) = True
-			.IndexType = IndexTypeEnum.xSAFITUnique
+			.IndexType = IndexTypeEnum.SAFNonUniqueIndex
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
@@ -154,7 +154,7 @@ Public Class GRBarCode
 			.Size = 127
 			.Attributes(ISAFFieldAttributeEnum.xETMandatory) = True
 			.Attributes(ISAFFieldAttributeEnum.xETNoEditable) = True
-			.IndexType = IndexTypeEnum.xSAFITNonUnique
+			.IndexType = IndexTypeEnum.SAFUniqueIndex
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
@@ -171,7 +171,7 @@ Public Class GRBarCode
 			.Size = 127
 			.Attributes(ISAFFieldAttributeEnum.xETMandatory) = True
 			.Attributes(ISAFFieldAttributeEnum.xETNoEditable) = True
-			.IndexType = IndexTypeEnum.xSAFITNonUnique
+			.IndexType = IndexTypeEnum.SAFUniqueIndex
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField

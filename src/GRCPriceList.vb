@@ -164,7 +164,7 @@ Public Class GRCPriceList
             .FType = SAFDataType.SAFINTEGER
             .Attributes(ISAFFieldAttributeEnum.KEY) = True
             .Attributes(ISAFFieldAttributeEnum.READ_ONLY) = True
-            .IndexType = IndexTypeEnum.PRIMARY_INDEX
+            .IndexType = IndexTypeEnum.SAFPrimaryIndex
         End With
         localFields.Add(myField)
 
@@ -206,7 +206,7 @@ Public Class GRCPriceList
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
             ' CODE and DXCODE each have a unique index. These match the U_ entries reported under
             ' saIndexes.
-            .IndexType = IndexTypeEnum.UNIQUE_INDEX
+            .IndexType = IndexTypeEnum.SAFUniqueIndex
         End With
         localFields.Add(myField)
 
@@ -218,7 +218,7 @@ Public Class GRCPriceList
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.NOT_NULL) = True
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
-            .IndexType = IndexTypeEnum.UNIQUE_INDEX
+            .IndexType = IndexTypeEnum.SAFUniqueIndex
         End With
         localFields.Add(myField)
 
@@ -257,7 +257,7 @@ Public Class GRCPriceList
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.NOT_NULL) = True
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
-            .IndexType = IndexTypeEnum.DUP_INDEX
+            .IndexType = IndexTypeEnum.SAFNonUniqueIndex
         End With
         localFields.Add(myField)
 
@@ -295,7 +295,7 @@ Public Class GRCPriceList
             .FType = SAFDataType.SAFINTEGER
             .Attributes(ISAFFieldAttributeEnum.READ_ONLY) = True
             .Attributes(ISAFFieldAttributeEnum.RELATION) = True
-            .IndexType = IndexTypeEnum.DUP_INDEX
+            .IndexType = IndexTypeEnum.SAFNonUniqueIndex
         End With
         localFields.Add(myField)
 
@@ -566,8 +566,8 @@ Public Class GRCPriceList
 
     Private Property ISAFObject_Attributes(ByVal index As SAFTypeLibNET.ISAFObjectAttributeEnum) As Object Implements SAFTypeLibNET.ISAFObject.Attributes
         Get
-            ' These index names match the fields given UNIQUE_INDEX or DUP_INDEX in InitFields, so
-            ' the two must be kept in step.
+            ' These index names match the fields given SAFUniqueIndex or SAFNonUniqueIndex in
+            ' InitFields, so the two must be kept in step.
             If index = ISAFObjectAttributeEnum.saIndexes Then
                 Dim myParams As ISAFParams = mSAFConnect.Parent.newISAFParams
                 SAFServFunctions.ParamsValue(myParams, "Clustered") = "ID"

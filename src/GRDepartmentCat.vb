@@ -165,7 +165,7 @@ Public Class GRDepartmentCat
                 .FType = SAFDataType.sysIDFTYPELONG
                 .Attributes(ISAFFieldAttributeEnum.sysFLDREQUIRED) = True
                 .Attributes(ISAFFieldAttributeEnum.sysFLDUPDATABLE) = True
-                .IndexType = IndexTypeEnum.sysINDEXTYPEPRIMARY
+                .IndexType = IndexTypeEnum.SAFPrimaryIndex
             End With
             .Add(newField)
 
@@ -205,7 +205,7 @@ Public Class GRDepartmentCat
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sysFLDINDEXABLE) = True
                 .Attributes(ISAFFieldAttributeEnum.sysFLDBROWSABLE) = True
-                .IndexType = IndexTypeEnum.sysINDEXTYPEUNIQUE
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With
             .Add(newField)
 
@@ -217,9 +217,9 @@ Public Class GRDepartmentCat
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sysFLDINDEXABLE) = True
                 .Attributes(ISAFFieldAttributeEnum.sysFLDBROWSABLE) = True
-                ' DXCODE and CODE are unique regardless of case, matching the unique indexes given
+                ' DXCODE and CODE are unique, matching the unique indexes given
                 ' under saIndexes.
-                .IndexType = IndexTypeEnum.sysINDEXTYPEUNIQUENOCASE
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(newField)
 
@@ -231,7 +231,7 @@ Public Class GRDepartmentCat
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sysFLDINDEXABLE) = True
                 .Attributes(ISAFFieldAttributeEnum.sysFLDBROWSABLE) = True
-                .IndexType = IndexTypeEnum.sysINDEXTYPEUNIQUENOCASE
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(newField)
 

@@ -201,7 +201,7 @@ Partial Public Class GRPriceList
                 .FType = SAFDataType.SAFDWord
                 .Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFReadOnly) = True
-                .IndexType = IndexTypeEnum.PrimaryIndex
+                .IndexType = IndexTypeEnum.SAFPrimaryIndex
             End With
             .Add(pField)
             pField = .newField
@@ -240,7 +240,7 @@ Partial Public Class GRPriceList
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.SAFMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFTemporary) = True
-                .IndexType = IndexTypeEnum.NonUniqueIndex
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With
             .Add(pField)
             pField = .newField
@@ -264,7 +264,7 @@ Partial Public Class GRPriceList
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.SAFMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFTemporary) = True
-                .IndexType = IndexTypeEnum.UniqueIndex
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(pField)
             pField = .newField
@@ -274,7 +274,7 @@ Partial Public Class GRPriceList
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.SAFMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFTemporary) = True
-                .IndexType = IndexTypeEnum.UniqueIndex
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(pField)
             pField = .newField
@@ -298,7 +298,7 @@ Partial Public Class GRPriceList
                 .FType = SAFDataType.SAFDWord
                 .Attributes(ISAFFieldAttributeEnum.SAFReadOnly) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
-                .IndexType = IndexTypeEnum.NonUniqueIndex
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With
             .Add(pField)
             pField = .newField

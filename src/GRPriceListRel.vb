@@ -68,7 +68,7 @@ Public Class GRPriceListRel
                 .FType = SAFDataType.SQL_INTEGER
                 .Attributes(ISAFFieldAttributeEnum.SYS_ALLOWNULL) = True
                 .Attributes(ISAFFieldAttributeEnum.SYS_TEXTSEARCH) = True
-                .IndexType = IndexTypeEnum.SPANISH_
+                .IndexType = IndexTypeEnum.SAFPrimaryIndex
             End With
             .Add(n)
 
@@ -153,7 +153,7 @@ Public Class GRPriceListRel
                 .FType = SAFDataType.SQL_INTEGER
                 .Attributes(ISAFFieldAttributeEnum.SYS_TEXTSEARCH) = True
                 .Attributes(ISAFFieldAttributeEnum.SYS_EXPORTABLE) = True
-                .IndexType = IndexTypeEnum.NORMAL_
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With
             .Add(n)
 

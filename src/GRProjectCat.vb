@@ -122,7 +122,7 @@ Public Class GRProjectCat
                 .FType = SAFDataType.SAF_INTEGER
                 .Attributes(ISAFFieldAttributeEnum.ATT_MUSTENTER) = True
                 .Attributes(ISAFFieldAttributeEnum.ATT_UNIQUE) = True
-                .IndexType = IndexTypeEnum.INDEX_PRIMARY
+                .IndexType = IndexTypeEnum.SAFPrimaryIndex
             End With
             .Add(Field)
 
@@ -158,7 +158,7 @@ Public Class GRProjectCat
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ATT_INDEX) = True
                 .Attributes(ISAFFieldAttributeEnum.ATT_MUSTSPECIFY) = True
-                .IndexType = IndexTypeEnum.INDEX_NO_UNIQUE
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With
             .Add(Field)
 
@@ -169,7 +169,7 @@ Public Class GRProjectCat
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ATT_INDEX) = True
                 .Attributes(ISAFFieldAttributeEnum.ATT_MUSTSPECIFY) = True
-                .IndexType = IndexTypeEnum.INDEX_UNIQUE
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(Field)
 
@@ -180,7 +180,7 @@ Public Class GRProjectCat
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ATT_INDEX) = True
                 .Attributes(ISAFFieldAttributeEnum.ATT_MUSTSPECIFY) = True
-                .IndexType = IndexTypeEnum.INDEX_UNIQUE
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(Field)
 
@@ -202,7 +202,7 @@ Public Class GRProjectCat
                 ' IDFIRST may be null for a record that has no first record. NEXT and FIRST below
                 ' join on this field.
                 .Attributes(ISAFFieldAttributeEnum.ATT_NULLABLE) = True
-                .IndexType = IndexTypeEnum.INDEX_NO_UNIQUE
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With
             .Add(Field)
 

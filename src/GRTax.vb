@@ -123,7 +123,7 @@ Public Class GRTax
                 .FType = SAFDataType.sbiLong
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeAutonumber) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeCalculated) = True
-                .IndexType = IndexTypeEnum.indexEQ
+                .IndexType = IndexTypeEnum.SAFPrimaryIndex
             End With
             .Add(field)
 
@@ -161,7 +161,7 @@ Public Class GRTax
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeRequired) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
                 ' Matches U_GRTax_CODE in the clustered-index attribute.
-                .IndexType = IndexTypeEnum.indexUnique
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(field)
 
@@ -192,7 +192,7 @@ Public Class GRTax
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
                 ' DXCODE is unique as well (U_GRTax_DXCODE). Update fills it before
                 ' CheckUniqueFields runs, so the check sees the final value.
-                .IndexType = IndexTypeEnum.indexUnique
+                .IndexType = IndexTypeEnum.SAFUniqueIndex
             End With
             .Add(field)
 
@@ -221,7 +221,7 @@ Public Class GRTax
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeRequired) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
-                .IndexType = IndexTypeEnum.indexNonUnique
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With
             .Add(field)
 
@@ -299,7 +299,7 @@ Public Class GRTax
                 .FType = SAFDataType.sbiLong
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeCalculated) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeNull) = True
-                .IndexType = IndexTypeEnum.indexNonUnique
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With
             .Add(field)
 
@@ -309,7 +309,7 @@ Public Class GRTax
                 .FType = SAFDataType.sbiLong
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeCalculated) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeNull) = True
-                .IndexType = IndexTypeEnum.indexNonUnique
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With
             .Add(field)
 
@@ -319,7 +319,7 @@ Public Class GRTax
                 .FType = SAFDataType.sbiLong
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeCalculated) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeNull) = True
-                .IndexType = IndexTypeEnum.indexNonUnique
+                .IndexType = IndexTypeEnum.SAFNonUniqueIndex
             End With
             .Add(field)
 

@@ -139,7 +139,7 @@ Public Class GRUnit
                 .FType = SAFTypeLibNET.SAFDataType.SAFINTEGER
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrNotNull) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrIndexed) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFIndexTypeCluster
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFPrimaryIndex
             End With
             pfields.Add(pfield)
 
@@ -220,7 +220,7 @@ Public Class GRUnit
                 .Size = 127
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrUnique) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrPopulated) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFIndexTypeAlternate
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFNonUniqueIndex
             End With
             pfields.Add(pfield)
 
@@ -232,7 +232,7 @@ Public Class GRUnit
                 .Size = 127
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrUnique) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrPopulated) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFIndexTypeDXMap
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFUniqueIndex
             End With
             pfields.Add(pfield)
 
@@ -255,7 +255,7 @@ Public Class GRUnit
                 .Size = 127
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrUnique) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrPopulated) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFIndexTypeDXMap
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFUniqueIndex
             End With
             pfields.Add(pfield)
 
@@ -266,7 +266,7 @@ Public Class GRUnit
                 .FType = SAFTypeLibNET.SAFDataType.SAFINTEGER
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrIndexed) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrForeignKey) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFIndexTypeAlternate
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFNonUniqueIndex
             End With
             pfields.Add(pfield)
 

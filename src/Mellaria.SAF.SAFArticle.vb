@@ -146,7 +146,7 @@ Public Class GRProject
             ' listed under saIndexes.
             .Attributes(ISAFFieldAttributeEnum.saFDAutoUpdate) = True
             .Attributes(ISAFFieldAttributeEnum.saFDSystemField) = True
-            .IndexType = IndexTypeEnum.saPrimaryIdx
+            .IndexType = IndexTypeEnum.SAFPrimaryIndex
         End With
         objOwnFields.Add(dbField)
         dbField = objOwnFields.newField()
@@ -178,7 +178,7 @@ Public Class GRProject
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.saFDNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.saFDBlankValue) = True
-            .IndexType = IndexTypeEnum.saStandardIdx
+            .IndexType = IndexTypeEnum.SAFNonUniqueIndex
         End With
         objOwnFields.Add(dbField)
         dbField = objOwnFields.newField()
@@ -197,7 +197,7 @@ Public Class GRProject
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.saFDNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.saFDBlankValue) = True
-            .IndexType = IndexTypeEnum.saSecondaryIdx
+            .IndexType = IndexTypeEnum.SAFUniqueIndex
         End With
         objOwnFields.Add(dbField)
         dbField = objOwnFields.newField()
@@ -207,7 +207,7 @@ Public Class GRProject
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.saFDNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.saFDBlankValue) = True
-            .IndexType = IndexTypeEnum.saSecondaryIdx
+            .IndexType = IndexTypeEnum.SAFUniqueIndex
         End With
         objOwnFields.Add(dbField)
         dbField = objOwnFields.newField()

@@ -171,45 +171,9 @@ Namespace SAFTypeLibNET
     End Enum
 
     Public Enum IndexTypeEnum
-        DUP_INDEX = 1
-        INDEX_NO_UNIQUE = 2
-        INDEX_PRIMARY = 3
-        INDEX_UNIQUE = 4
-        IndexClustered = 5
-        indexEQ = 6
-        IndexNonClustered = 7
-        indexNonUnique = 8
-        IndexTypeClustered = 9
-        IndexTypeIndex = 10
-        IndexTypeUnique = 11
-        IndexUnique = 12
-        NonUniqueIndex = 13
-        NORMAL_ = 14
-        PRIMARY_INDEX = 15
-        PrimaryIndex = 16
-        SAF_IX_PRIMARY = 17
-        SAF_IX_RELATION = 18
-        SAF_IX_SECONDARY = 19
-        SAFIndexTypeAlternate = 20
-        SAFIndexTypeCluster = 21
-        SAFIndexTypeDXMap = 22
-        SAFNonUniqueIndex = 23
-        SAFPrimaryIndex = 24
-        SAFUniqueIndex = 25
-        saImportExportIndex = 26
-        saPrimaryIdx = 27
-        saSecondaryIdx = 28
-        saStandardIdx = 29
-        saSysIndex = 30
-        SPANISH_ = 31
-        sysINDEXTYPEPRIMARY = 32
-        sysINDEXTYPEUNIQUE = 33
-        sysINDEXTYPEUNIQUENOCASE = 34
-        UNIQUE_INDEX = 35
-        UniqueIndex = 36
-        xSAFITNoDuplicate = 37
-        xSAFITNonUnique = 38
-        xSAFITUnique = 39
+        SAFPrimaryIndex = 1
+        SAFUniqueIndex = 2
+        SAFNonUniqueIndex = 3
     End Enum
 
     ' bit flags: links combine them with Or
