@@ -116,7 +116,7 @@ Public Class DRStore
             .Add(newField)
             newField = .newField
             With newField
-                .Name = "SYS_FLAGS" : .FType = SAFDataType.SAFByte : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeIndex) = True
+                .Name = "SYS_FLAGS" : .FType = SAFDataType.SAFLong : .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeIndex) = True
             End With
             .Add(newField)
             newField = .newField
@@ -180,7 +180,7 @@ Public Class DRStore
                 ' The link property pairs the child column IDDRSTORE with this record's ID, the
                 ' same column the link query filters on. The same pattern is used by the other
                 ' child links below.
-                .Name = "DRSTORECATREL" : .FType = SAFDataType.SAFLink : .LinkObject = "DRSTORECATREL" : .LinkAttributes = LinkAttributeEnum.LinkAttributeExtended Or LinkAttributeEnum.LinkAttributeMembers Or LinkAttributeEnum.LinkAttributeMultiple : .LinkQuery = "IDDRSTORE=<?>" : With .LinkProperty : .Name = "IDDRSTORE" : .Value = "ID" : End With
+                .Name = "DRSTORECATREL" : .FType = SAFDataType.SAFObject : .LinkObject = "DRSTORECATREL" : .LinkAttributes = LinkAttributeEnum.LinkAttributeExtended Or LinkAttributeEnum.LinkAttributeMembers Or LinkAttributeEnum.LinkAttributeMultiple : .LinkQuery = "IDDRSTORE=<?>" : With .LinkProperty : .Name = "IDDRSTORE" : .Value = "ID" : End With
             End With
             .Add(newField)
             newField = .newField
@@ -188,39 +188,39 @@ Public Class DRStore
                 ' Lookup links are read-only and resolved from a foreign key column of this
                 ' record. COMPLPRICELIST and GRPRICELIST both point at GRPRICELIST through
                 ' different columns.
-                .Name = "COMPLPRICELIST" : .FType = SAFDataType.SAFLink : .LinkObject = "GRPRICELIST" : .LinkAttributes = LinkAttributeEnum.LinkAttributeReadOnly : .LinkQuery = "ID=<?>" : With .LinkProperty : .Name = "ID" : .Value = "IDCOMPLPRICELIST" : End With
+                .Name = "COMPLPRICELIST" : .FType = SAFDataType.SAFObject : .LinkObject = "GRPRICELIST" : .LinkAttributes = LinkAttributeEnum.LinkAttributeReadOnly : .LinkQuery = "ID=<?>" : With .LinkProperty : .Name = "ID" : .Value = "IDCOMPLPRICELIST" : End With
             End With
             .Add(newField)
             newField = .newField
             With newField
-                .Name = "GRPRICELIST" : .FType = SAFDataType.SAFLink : .LinkObject = "GRPRICELIST" : .LinkAttributes = LinkAttributeEnum.LinkAttributeReadOnly : .LinkQuery = "ID=<?>" : With .LinkProperty : .Name = "ID" : .Value = "IDGRPRICELIST" : End With
+                .Name = "GRPRICELIST" : .FType = SAFDataType.SAFObject : .LinkObject = "GRPRICELIST" : .LinkAttributes = LinkAttributeEnum.LinkAttributeReadOnly : .LinkQuery = "ID=<?>" : With .LinkProperty : .Name = "ID" : .Value = "IDGRPRICELIST" : End With
             End With
             .Add(newField)
             newField = .newField
             With newField
-                .Name = "GRCOMMENT" : .FType = SAFDataType.SAFLink : .LinkObject = "GRCOMMENT" : .LinkAttributes = LinkAttributeEnum.LinkAttributeExtended Or LinkAttributeEnum.LinkAttributeMultiple : .LinkQuery = "IDDRSTORE=<?>" : With .LinkProperty : .Name = "IDDRSTORE" : .Value = "ID" : End With
+                .Name = "GRCOMMENT" : .FType = SAFDataType.SAFObject : .LinkObject = "GRCOMMENT" : .LinkAttributes = LinkAttributeEnum.LinkAttributeExtended Or LinkAttributeEnum.LinkAttributeMultiple : .LinkQuery = "IDDRSTORE=<?>" : With .LinkProperty : .Name = "IDDRSTORE" : .Value = "ID" : End With
             End With
             .Add(newField)
             newField = .newField
             With newField
-                .Name = "GDOCUMENT" : .FType = SAFDataType.SAFLink : .LinkObject = "GDOCUMENT" : .LinkAttributes = LinkAttributeEnum.LinkAttributeMultiple : .LinkQuery = "IDDRSTORE=<?>" : With .LinkProperty : .Name = "IDDRSTORE" : .Value = "ID" : End With
-            End With
-            .Add(newField)
-
-            newField = .newField
-            With newField
-                .Name = "DCURBALANCESTORE" : .FType = SAFDataType.SAFLink : .LinkObject = "DCURBALANCESTORE" : .LinkAttributes = LinkAttributeEnum.LinkAttributeExtended Or LinkAttributeEnum.LinkAttributeMultiple : .LinkQuery = "IDDRSTORE=<?>" : With .LinkProperty : .Name = "IDDRSTORE" : .Value = "ID" : End With
+                .Name = "GDOCUMENT" : .FType = SAFDataType.SAFObject : .LinkObject = "GDOCUMENT" : .LinkAttributes = LinkAttributeEnum.LinkAttributeMultiple : .LinkQuery = "IDDRSTORE=<?>" : With .LinkProperty : .Name = "IDDRSTORE" : .Value = "ID" : End With
             End With
             .Add(newField)
 
             newField = .newField
             With newField
-                .Name = "GRCOMPANY" : .FType = SAFDataType.SAFLink : .LinkObject = "GRCOMPANY" : .LinkAttributes = LinkAttributeEnum.LinkAttributeReadOnly : .LinkQuery = "ID=<?>" : With .LinkProperty : .Name = "ID" : .Value = "IDGRCOMPANY" : End With
+                .Name = "DCURBALANCESTORE" : .FType = SAFDataType.SAFObject : .LinkObject = "DCURBALANCESTORE" : .LinkAttributes = LinkAttributeEnum.LinkAttributeExtended Or LinkAttributeEnum.LinkAttributeMultiple : .LinkQuery = "IDDRSTORE=<?>" : With .LinkProperty : .Name = "IDDRSTORE" : .Value = "ID" : End With
+            End With
+            .Add(newField)
+
+            newField = .newField
+            With newField
+                .Name = "GRCOMPANY" : .FType = SAFDataType.SAFObject : .LinkObject = "GRCOMPANY" : .LinkAttributes = LinkAttributeEnum.LinkAttributeReadOnly : .LinkQuery = "ID=<?>" : With .LinkProperty : .Name = "ID" : .Value = "IDGRCOMPANY" : End With
             End With
             .Add(newField)
             newField = .newField
             With newField
-                .Name = "DRSTOCKRESERVE" : .FType = SAFDataType.SAFLink : .LinkObject = "DRSTOCKRESERVE" : .LinkAttributes = LinkAttributeEnum.LinkAttributeMultiple : .LinkQuery = "IDDRSTORE=<?>" : With .LinkProperty : .Name = "IDDRSTORE" : .Value = "ID" : End With
+                .Name = "DRSTOCKRESERVE" : .FType = SAFDataType.SAFObject : .LinkObject = "DRSTOCKRESERVE" : .LinkAttributes = LinkAttributeEnum.LinkAttributeMultiple : .LinkQuery = "IDDRSTORE=<?>" : With .LinkProperty : .Name = "IDDRSTORE" : .Value = "ID" : End With
             End With
             .Add(newField)
 

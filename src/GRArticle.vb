@@ -244,7 +244,7 @@ End Function
             .Clear()
             fld = .newField : With fld
                 .Name = "ID"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Key) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .IndexType = IndexTypeEnum.SAFPrimaryIndex
@@ -252,33 +252,33 @@ End Function
 
             fld = .newField : With fld
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType_Long
+                .FType = SAFLong
                  .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 1
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "ACTIVE"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 1
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "ALTQMULTIPLIER"
-                .FType = SAFDataType_Money
+                .FType = SAFCurrency
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "ARTICLETYPE"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 1
                 .DefaultValue = "G"
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
@@ -286,7 +286,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "CATEGORY"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Searchable) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
@@ -294,7 +294,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "CODE"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Searchable) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
@@ -303,39 +303,39 @@ End Function
 
             fld = .newField : With fld
                 .Name = "COMPLETIONTYPEIN"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 1
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "COMPLETIONTYPEOUT"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 1
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "CONTENTQUANTITY"
-                .FType = SAFDataType_Money
+                .FType = SAFCurrency
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "COST"
-                .FType = SAFDataType_Single
+                .FType = SAFDouble
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "COUNTCOST"
-                .FType = SAFDataType_Boolean
+                .FType = SAFBoolean
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "COUNTRY"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Searchable) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
@@ -343,13 +343,13 @@ End Function
 
             fld = .newField : With fld
                 .Name = "DESCRIPTION"
-                .FType = SAFDataType_Memo
+                .FType = SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "DXCODE"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Searchable) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
@@ -358,7 +358,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "EXPORTCODE"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Searchable) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
@@ -366,32 +366,32 @@ End Function
 
             fld = .newField : With fld
                 .Name = "FILELINK"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 255
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "FINDLASTCOST"
-                .FType = SAFDataType_Boolean
+                .FType = SAFBoolean
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "LASTCOST"
-                .FType = SAFDataType_Single
+                .FType = SAFDouble
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "MNQUANTITY"
-                .FType = SAFDataType_Money
+                .FType = SAFCurrency
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "NAME"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Searchable) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
@@ -399,7 +399,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "NAME_ENG"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Searchable) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
@@ -407,32 +407,32 @@ End Function
 
             fld = .newField : With fld
                 .Name = "NETMASS"
-                .FType = SAFDataType_Money
+                .FType = SAFCurrency
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "PACKAGEPRICE"
-                .FType = SAFDataType_Single
+                .FType = SAFDouble
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "QUANTITYTYPE"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 1
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "SAFETYSTOCK"
-                .FType = SAFDataType_Money
+                .FType = SAFCurrency
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "SAFINDEX"
-                .FType = SAFDataType_String
+                .FType = SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Searchable) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
@@ -440,33 +440,33 @@ End Function
 
             fld = .newField : With fld
                 .Name = "TAREMULTIPLIER"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Optional) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "TS"
-                .FType = SAFDataType_Date
+                .FType = SAFDateTime
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "IDGRUNIT"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "IDDRSTORE"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "IDGRARTICLEPRICECAT"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -474,7 +474,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "IDGRCOMPANY"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -482,7 +482,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "IDEXPENSEACCOUNT"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -490,7 +490,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "IDSTOREACCOUNT"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -498,7 +498,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "IDREALACCOUNT"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -506,7 +506,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "IDREALEXPENSEACCOUNT"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -514,7 +514,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "IDPACKAGEARTICLE"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -522,7 +522,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "IDMASTERARTICLE"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -530,21 +530,21 @@ End Function
 
             fld = .newField : With fld
                 .Name = "IDGRTAX"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "IDDRINTRCNCODE"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
             End With : .Add(fld)
 
             fld = .newField : With fld
                 .Name = "IDSAFFILE"
-                .FType = SAFDataType_Integer
+                .FType = SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_Unique) = True
                 .Attributes(ISAFFieldAttributeEnum.ISAFField_ForeignKey) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -552,7 +552,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "GRBARCODE"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRBARCODE"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery _
                  Or LinkAttributeEnum.LinkDeep
@@ -565,7 +565,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "GRUNIT"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRUNIT"
                 .LinkAttributes = LinkAttributeEnum.LinkReferenced
                 .LinkQuery = "ID=<?>"
@@ -577,7 +577,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "GRARTICLECATREL"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRARTICLECATREL"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery _
                  Or LinkAttributeEnum.LinkDeep _
@@ -591,7 +591,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "GRARTCOMPLETION"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRARTCOMPLETION"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery _
                  Or LinkAttributeEnum.LinkDeep
@@ -604,7 +604,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "DRSTORE"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "DRSTORE"
                 .LinkAttributes = LinkAttributeEnum.LinkReferenced
                 .LinkQuery = "ID=<?>"
@@ -616,7 +616,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "GRPRICELISTREL"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRPRICELISTREL"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery _
                  Or LinkAttributeEnum.LinkDeep _
@@ -630,7 +630,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "GRCPRICELISTREL"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRCPRICELISTREL"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery _
                  Or LinkAttributeEnum.LinkDeep _
@@ -644,7 +644,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "GRARTICLEPRICECAT"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRARTICLEPRICECAT"
                 .LinkAttributes = LinkAttributeEnum.LinkReferenced
                 .LinkQuery = "ID=<?>"
@@ -656,7 +656,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "GRCOMPANY"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRCOMPANY"
                 .LinkAttributes = LinkAttributeEnum.LinkReferenced
                 .LinkQuery = "ID=<?>"
@@ -668,7 +668,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "GRCOMMENT"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRCOMMENT"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery _
                  Or LinkAttributeEnum.LinkDeep
@@ -681,7 +681,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "SUBSTITUTES"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRARTICLESUBST"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery _
                  Or LinkAttributeEnum.LinkDeep _
@@ -695,7 +695,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "GRARTICLESUBST"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRARTICLESUBST"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery _
                  Or LinkAttributeEnum.LinkDeep
@@ -708,7 +708,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "EXPENSEACCOUNT"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "BRACCOUNT"
                 .LinkAttributes = LinkAttributeEnum.LinkReferenced
                 .LinkQuery = "ID=<?>"
@@ -720,7 +720,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "STOREACCOUNT"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "BRACCOUNT"
                 .LinkAttributes = LinkAttributeEnum.LinkReferenced
                 .LinkQuery = "ID=<?>"
@@ -732,7 +732,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "REALACCOUNT"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "BRACCOUNT"
                 .LinkAttributes = LinkAttributeEnum.LinkReferenced
                 .LinkQuery = "ID=<?>"
@@ -744,7 +744,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "REALEXPENSEACCOUNT"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "BRACCOUNT"
                 .LinkAttributes = LinkAttributeEnum.LinkReferenced
                 .LinkQuery = "ID=<?>"
@@ -756,7 +756,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "PAARTICLE"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRARTICLE"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery
                 .LinkQuery = "IDPACKAGEARTICLE=<?>"
@@ -768,7 +768,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "PACKAGEARTICLE"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRARTICLE"
                 .LinkAttributes = LinkAttributeEnum.LinkReferenced
                 .LinkQuery = "ID=<?>"
@@ -780,7 +780,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "MAARTICLE"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRARTICLE"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery
                 .LinkQuery = "IDMASTERARTICLE=<?>"
@@ -792,7 +792,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "MASTERARTICLE"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRARTICLE"
                 .LinkAttributes = LinkAttributeEnum.LinkReferenced
                 .LinkQuery = "ID=<?>"
@@ -804,7 +804,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "GRTAX"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRTAX"
                 .LinkAttributes = LinkAttributeEnum.LinkReferenced
                 .LinkQuery = "ID=<?>"
@@ -816,7 +816,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "DRINTRCNCODE"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "DRINTRCNCODE"
                 .LinkAttributes = LinkAttributeEnum.LinkReferenced
                 .LinkQuery = "ID=<?>"
@@ -828,7 +828,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "GRCLASSROW"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "GRCLASSROW"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery
                 .LinkQuery = "IDGRARTICLE=<?>"
@@ -840,7 +840,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "MRBOM"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "MRBOM"
                 .LinkAttributes = LinkAttributeEnum.LinkDeep _
                  Or LinkAttributeEnum.LinkGetSelect
@@ -853,7 +853,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "SDORDERROW"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "SDORDERROW"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery
                 .LinkQuery = "IDGRARTICLE=<?>"
@@ -865,7 +865,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "MRROUTEARTREL"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "MRROUTEARTREL"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery _
                  Or LinkAttributeEnum.LinkDeep
@@ -878,7 +878,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "DCURPOSBALANCE"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "DCURPOSBALANCE"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery _
                  Or LinkAttributeEnum.LinkDeep
@@ -891,7 +891,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "DRPACKAGEART"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "DRPACKAGEART"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery _
                  Or LinkAttributeEnum.LinkDeep
@@ -904,7 +904,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "DRPOSITIONARTCAT"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "DRPOSITIONARTCAT"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery _
                  Or LinkAttributeEnum.LinkDeep
@@ -917,7 +917,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "PDINVOICEROW"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "PDINVOICEROW"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery
                 .LinkQuery = "IDGRARTICLE=<?>"
@@ -929,7 +929,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "PDORDERROW"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "PDORDERROW"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery
                 .LinkQuery = "IDGRARTICLE=<?>"
@@ -941,7 +941,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "SDINVOICEROW"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "SDINVOICEROW"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery
                 .LinkQuery = "IDGRARTICLE=<?>"
@@ -953,7 +953,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "DDSTOREDROW"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "DDSTOREDROW"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery
                 .LinkQuery = "IDGRARTICLE=<?>"
@@ -965,7 +965,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "DCURBALANCESTORE"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "DCURBALANCESTORE"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery _
                  Or LinkAttributeEnum.LinkDeep
@@ -978,7 +978,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "SAFFILE"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "SAFFILE"
                 .LinkAttributes = LinkAttributeEnum.LinkReferenced
                 .LinkQuery = "ID=<?>"
@@ -990,7 +990,7 @@ End Function
 
             fld = .newField : With fld
                 .Name = "DRSTOCKRESERVE"
-                .FType = SAFDataType_SAFObject
+                .FType = SAFObject
                 .LinkObject = "DRSTOCKRESERVE"
                 .LinkAttributes = LinkAttributeEnum.LinkMemberQuery
                 .LinkQuery = "IDGRARTICLE=<?>"

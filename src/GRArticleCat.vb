@@ -142,7 +142,7 @@ Public Class GRArticleCat
             F = .newField
             With F
                 .Name = "ID"
-                .FType = SAFDataType.saInteger
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.saFldInsert) = True
                 .Attributes(ISAFFieldAttributeEnum.saFldUpdate) = True
                 .IndexType = IndexTypeEnum.SAFPrimaryIndex
@@ -151,14 +151,14 @@ Public Class GRArticleCat
             F = .newField
             With F
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.saFlags
+                .FType = SAFDataType.SAFLong
                 .Attributes(ISAFFieldAttributeEnum.saFldUpdate) = True
             End With
             .Add(F)
             F = .newField
             With F
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType.saString
+                .FType = SAFDataType.SAFChar
                 .Size = 1
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
             End With
@@ -166,14 +166,14 @@ Public Class GRArticleCat
             F = .newField
             With F
                 .Name = "TS"
-                .FType = SAFDataType.saTimeStamp
+                .FType = SAFDataType.SAFDateTime
                 .Attributes(ISAFFieldAttributeEnum.saFldUpdate) = True
             End With
             .Add(F)
             F = .newField
             With F
                 .Name = "NAME"
-                .FType = SAFDataType.saString
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
@@ -182,14 +182,14 @@ Public Class GRArticleCat
             F = .newField
             With F
                 .Name = "L5ORDER"
-                .FType = SAFDataType.saInteger64
+                .FType = SAFDataType.SAFBigInt
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
             End With
             .Add(F)
             F = .newField
             With F
                 .Name = "L5NAME"
-                .FType = SAFDataType.saString
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
@@ -198,14 +198,14 @@ Public Class GRArticleCat
             F = .newField
             With F
                 .Name = "L4ORDER"
-                .FType = SAFDataType.saInteger64
+                .FType = SAFDataType.SAFBigInt
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
             End With
             .Add(F)
             F = .newField
             With F
                 .Name = "L4NAME"
-                .FType = SAFDataType.saString
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
@@ -214,14 +214,14 @@ Public Class GRArticleCat
             F = .newField
             With F
                 .Name = "L3ORDER"
-                .FType = SAFDataType.saInteger64
+                .FType = SAFDataType.SAFBigInt
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
             End With
             .Add(F)
             F = .newField
             With F
                 .Name = "L3NAME"
-                .FType = SAFDataType.saString
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
@@ -230,14 +230,14 @@ Public Class GRArticleCat
             F = .newField
             With F
                 .Name = "L2ORDER"
-                .FType = SAFDataType.saInteger64
+                .FType = SAFDataType.SAFBigInt
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
             End With
             .Add(F)
             F = .newField
             With F
                 .Name = "L2NAME"
-                .FType = SAFDataType.saString
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
@@ -246,14 +246,14 @@ Public Class GRArticleCat
             F = .newField
             With F
                 .Name = "L1ORDER"
-                .FType = SAFDataType.saInteger64
+                .FType = SAFDataType.SAFBigInt
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
             End With
             .Add(F)
             F = .newField
             With F
                 .Name = "L1NAME"
-                .FType = SAFDataType.saString
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
@@ -262,7 +262,7 @@ Public Class GRArticleCat
             F = .newField
             With F
                 .Name = "DXCODE"
-                .FType = SAFDataType.saString
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
@@ -272,7 +272,7 @@ Public Class GRArticleCat
             F = .newField
             With F
                 .Name = "CODE"
-                .FType = SAFDataType.saString
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
@@ -282,7 +282,7 @@ Public Class GRArticleCat
             F = .newField
             With F
                 .Name = "CATEGORY"
-                .FType = SAFDataType.saString
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.saFldType) = True
@@ -291,7 +291,7 @@ Public Class GRArticleCat
             F = .newField
             With F
                 .Name = "GRARTICLECATREL"
-                .FType = SAFDataType.saExpandable
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "GRARTICLECATREL"
                 .LinkAttributes = LinkAttributeEnum.saLinkAll Or _
                                   LinkAttributeEnum.saLinkMaster

@@ -74,7 +74,7 @@ Public Class GRArticlePriceCat
 			fld = .newField()
 			With fld
 				.Name = "ID"
-				.FType = SAFDataType.SDT_INT
+				.FType = SAFDataType.SAFInteger
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_PRIMARYKEY) = True
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_COMMONREADONLY) = True
 				.IndexType = IndexTypeEnum.SAFPrimaryIndex
@@ -85,7 +85,7 @@ Public Class GRArticlePriceCat
 			fld = .newField()
 			With fld
 				.Name = "SYS_FLAGS"
-				.FType = SAFDataType.SDT_BITMASK
+				.FType = SAFDataType.SAFLong
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_COMMONREADONLY) = True
 			End With
 			.Add(fld)
@@ -94,7 +94,7 @@ Public Class GRArticlePriceCat
 			fld = .newField()
 			With fld
 				.Name = "RECORD_STATE"
-				.FType = SAFDataType.SDT_TEXT
+				.FType = SAFDataType.SAFChar
 				.Size = 1
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_DEFAULT) = True
 			End With
@@ -104,7 +104,7 @@ Public Class GRArticlePriceCat
 			fld = .newField()
 			With fld
 				.Name = "TS"
-				.FType = SAFDataType.SDT_TIMESTAMP
+				.FType = SAFDataType.SAFDateTime
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_COMMONREADONLY) = True
 			End With
 			.Add(fld)
@@ -113,7 +113,7 @@ Public Class GRArticlePriceCat
 			fld = .newField()
 			With fld
 				.Name = "NAME"
-				.FType = SAFDataType.SDT_TEXT
+				.FType = SAFDataType.SAFChar
 				.Size = 127
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_LOCALIZEDREQUEST) = True
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_DEFAULT) = True
@@ -124,7 +124,7 @@ Public Class GRArticlePriceCat
 			fld = .newField()
 			With fld
 				.Name = "DXCODE"
-				.FType = SAFDataType.SDT_TEXT
+				.FType = SAFDataType.SAFChar
 				.Size = 127
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_LOCALIZEDREQUEST) = True
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_DEFAULT) = True
@@ -136,7 +136,7 @@ Public Class GRArticlePriceCat
 			fld = .newField()
 			With fld
 				.Name = "CODE"
-				.FType = SAFDataType.SDT_TEXT
+				.FType = SAFDataType.SAFChar
 				.Size = 127
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_LOCALIZEDREQUEST) = True
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_DEFAULT) = True
@@ -148,7 +148,7 @@ Public Class GRArticlePriceCat
 			fld = .newField()
 			With fld
 				.Name = "IDGRPRICELIST"
-				.FType = SAFDataType.SDT_INT
+				.FType = SAFDataType.SAFInteger
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_COMMONREADONLY) = True
 				' Every record needs a price list, and general edits cannot change it.
 				.Attributes(ISAFFieldAttributeEnum.SAF_FA_MANDATORY) = True
@@ -160,7 +160,7 @@ Public Class GRArticlePriceCat
 			fld = .newField()
 			With fld
 				.Name = "GRARTICLE"
-				.FType = SAFDataType.SDT_OBJECT
+				.FType = SAFDataType.SAFObject
 				.LinkObject = "GRARTICLE"
 				.LinkAttributes = LinkAttributeEnum.SAF_LA_COMPOSITION + LinkAttributeEnum.SAF_LA_SERVERPARAM
 				' <?> takes this record's ID, so linked GRARTICLE rows are those whose
@@ -177,7 +177,7 @@ Public Class GRArticlePriceCat
 			fld = .newField()
 			With fld
 				.Name = "GRPRICECATREL"
-				.FType = SAFDataType.SDT_OBJECT
+				.FType = SAFDataType.SAFObject
 				.LinkObject = "GRPRICECATREL"
 				.LinkAttributes = LinkAttributeEnum.SAF_LA_COMPOSITION + LinkAttributeEnum.SAF_LA_SERVERPARAM + LinkAttributeEnum.SAF_LA_LOCAL
 				.LinkQuery = "IDGRARTICLEPRICECAT=<?>"
@@ -192,7 +192,7 @@ Public Class GRArticlePriceCat
 			fld = .newField()
 			With fld
 				.Name = "GRPRICELIST"
-				.FType = SAFDataType.SDT_OBJECT
+				.FType = SAFDataType.SAFObject
 				.LinkObject = "GRPRICELIST"
 				.LinkAttributes = LinkAttributeEnum.SAF_LA_OBJECTAGGREGATION
 				.LinkQuery = "ID=<?>"

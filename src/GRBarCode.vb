@@ -109,7 +109,7 @@ Public Class GRBarCode
 		mField = mFields.newField
 		With mField
 			.Name = "ID"
-			.FType = SAFDataType.xSDTInteger
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.xETAutoIncrement) = True
 			.Attributes(ISAFFieldAttributeEnum.xETHidden) = True
 			.IndexType = IndexTypeEnum.SAFPrimaryIndex
@@ -118,14 +118,14 @@ Public Class GRBarCode
 		mField = mFields.newField
 		With mField
 			.Name = "SYS_FLAGS"
-			.FType = SAFDataType.xSDTInt32
+			.FType = SAFDataType.SAFLong
 			.Attributes(ISAFFieldAttributeEnum.xETHidden) = True
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
 		With mField
 			.Name = "RECORD_STATE"
-			.FType = SAFDataType.xSDTVarchar
+			.FType = SAFDataType.SAFChar
 			.Size = 1
 			.Attributes(ISAFFieldAttributeEnum.xETNoEditable) = True
 		End With
@@ -133,14 +133,14 @@ Public Class GRBarCode
 		mField = mFields.newField
 		With mField
 			.Name = "TS"
-			.FType = SAFDataType.xSDTDate
+			.FType = SAFDataType.SAFDateTime
 			.Attributes(ISAFFieldAttributeEnum.xETHidden) = True
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
 		With mField
 			.Name = "NAME"
-			.FType = SAFDataType.xSDTVarchar
+			.FType = SAFDataType.SAFChar
 			.Size = 127
 			.Attributes(ISAFFieldAttributeEnum.xETMandatory) = True
 			.Attributes(ISAFFieldAttributeEnum.xETNoEditable) = True
@@ -150,7 +150,7 @@ Public Class GRBarCode
 		mField = mFields.newField
 		With mField
 			.Name = "DXCODE"
-			.FType = SAFDataType.xSDTVarchar
+			.FType = SAFDataType.SAFChar
 			.Size = 127
 			.Attributes(ISAFFieldAttributeEnum.xETMandatory) = True
 			.Attributes(ISAFFieldAttributeEnum.xETNoEditable) = True
@@ -160,14 +160,14 @@ Public Class GRBarCode
 		mField = mFields.newField
 		With mField
 			.Name = "CONTENTQUANTITY"
-			.FType = SAFDataType.xSDTBig
+			.FType = SAFDataType.SAFCurrency
 			.Attributes(ISAFFieldAttributeEnum.xETNoEditable) = True
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
 		With mField
 			.Name = "CODE"
-			.FType = SAFDataType.xSDTVarchar
+			.FType = SAFDataType.SAFChar
 			.Size = 127
 			.Attributes(ISAFFieldAttributeEnum.xETMandatory) = True
 			.Attributes(ISAFFieldAttributeEnum.xETNoEditable) = True
@@ -177,7 +177,7 @@ Public Class GRBarCode
 		mField = mFields.newField
 		With mField
 			.Name = "IDGRARTICLE"
-			.FType = SAFDataType.xSDTInteger
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.xETHidden) = True
 			.Attributes(ISAFFieldAttributeEnum.xETReadOnly) = True
 		End With
@@ -185,7 +185,7 @@ Public Class GRBarCode
 		mField = mFields.newField
 		With mField
 			.Name = "IDGRUNIT"
-			.FType = SAFDataType.xSDTInteger
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.xETHidden) = True
 			.Attributes(ISAFFieldAttributeEnum.xETReadOnly) = True
 		End With
@@ -195,7 +195,7 @@ Public Class GRBarCode
 		' below works the same way through IDGRUNIT.
 		With mField
 			.Name = "GRARTICLE"
-			.FType = SAFDataType.xSDTFieldLink
+			.FType = SAFDataType.SAFObject
 			.LinkObject = "GRARTICLE"
 			.LinkAttributes = LinkAttributeEnum.xLALookup
 			.LinkQuery = "ID=<?>"
@@ -208,7 +208,7 @@ Public Class GRBarCode
 		mField = mFields.newField
 		With mField
 			.Name = "GRUNIT"
-			.FType = SAFDataType.xSDTFieldLink
+			.FType = SAFDataType.SAFObject
 			.LinkObject = "GRUNIT"
 			.LinkAttributes = LinkAttributeEnum.xLALookup
 			.LinkQuery = "ID=<?>"

@@ -161,7 +161,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "ID"
-            .FType = SAFDataType.SAFINTEGER
+            .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.KEY) = True
             .Attributes(ISAFFieldAttributeEnum.READ_ONLY) = True
             .IndexType = IndexTypeEnum.SAFPrimaryIndex
@@ -172,7 +172,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.SAFLONG
+            .FType = SAFDataType.SAFLong
             .Attributes(ISAFFieldAttributeEnum.READ_ONLY) = True
         End With
         localFields.Add(myField)
@@ -181,7 +181,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "RECORD_STATE"
-            .FType = SAFDataType.SAFCHARACTER
+            .FType = SAFDataType.SAFChar
             .Size = 1
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
         End With
@@ -191,7 +191,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "BEGINDATE"
-            .FType = SAFDataType.SAFDATE
+            .FType = SAFDataType.SAFDateTime
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
         End With
         localFields.Add(myField)
@@ -200,7 +200,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "CODE"
-            .FType = SAFDataType.SAFCHARACTER
+            .FType = SAFDataType.SAFChar
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.NOT_NULL) = True
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
@@ -214,7 +214,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "DXCODE"
-            .FType = SAFDataType.SAFCHARACTER
+            .FType = SAFDataType.SAFChar
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.NOT_NULL) = True
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
@@ -226,7 +226,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "ENDDATE"
-            .FType = SAFDataType.SAFDATE
+            .FType = SAFDataType.SAFDateTime
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
         End With
         localFields.Add(myField)
@@ -235,7 +235,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "ISBRUTO"
-            .FType = SAFDataType.SAFBOOLEAN
+            .FType = SAFDataType.SAFBoolean
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
         End With
         localFields.Add(myField)
@@ -244,7 +244,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "ISCERTIFIED"
-            .FType = SAFDataType.SAFBOOLEAN
+            .FType = SAFDataType.SAFBoolean
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
         End With
         localFields.Add(myField)
@@ -253,7 +253,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "NAME"
-            .FType = SAFDataType.SAFCHARACTER
+            .FType = SAFDataType.SAFChar
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.NOT_NULL) = True
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
@@ -265,7 +265,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "TS"
-            .FType = SAFDataType.SAFDATE
+            .FType = SAFDataType.SAFDateTime
             .Attributes(ISAFFieldAttributeEnum.READ_ONLY) = True
         End With
         localFields.Add(myField)
@@ -274,7 +274,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "VALIDFORALL"
-            .FType = SAFDataType.SAFBOOLEAN
+            .FType = SAFDataType.SAFBoolean
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
         End With
         localFields.Add(myField)
@@ -283,7 +283,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "VALIDFORALLEXCEPTIONS"
-            .FType = SAFDataType.SAFBOOLEAN
+            .FType = SAFDataType.SAFBoolean
             .Attributes(ISAFFieldAttributeEnum.NOT_COMPARABLE) = True
         End With
         localFields.Add(myField)
@@ -292,7 +292,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "IDGRPRICELIST"
-            .FType = SAFDataType.SAFINTEGER
+            .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.READ_ONLY) = True
             .Attributes(ISAFFieldAttributeEnum.RELATION) = True
             .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -303,7 +303,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "IDGRCURRENCY"
-            .FType = SAFDataType.SAFINTEGER
+            .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.READ_ONLY) = True
             .Attributes(ISAFFieldAttributeEnum.RELATION) = True
         End With
@@ -313,7 +313,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "GRCPRICELCOMPANY"
-            .FType = SAFDataType.DATA_GROUP
+            .FType = SAFDataType.SAFObject
             .LinkObject = "GRCPRICELCOMPANY"
             ' Owned child rows are linked by their IDGRCPRICELIST column, which is filled from
             ' this record's ID.
@@ -330,7 +330,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "GRCPRICELISTREL"
-            .FType = SAFDataType.DATA_GROUP
+            .FType = SAFDataType.SAFObject
             .LinkObject = "GRCPRICELISTREL"
             .LinkAttributes = LinkAttributeEnum.LINK_OWNER + LinkAttributeEnum.LINK_DEEP_QUERY + LinkAttributeEnum.LINK_MEMBER_QUERY
             .LinkQuery = "IDGRCPRICELIST=<?>"
@@ -345,7 +345,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "GRPRICELIST"
-            .FType = SAFDataType.DATA_GROUP
+            .FType = SAFDataType.SAFObject
             .LinkObject = "GRPRICELIST"
             .LinkAttributes = LinkAttributeEnum.LINK_LAZY_INIT
             .LinkQuery = "ID=<?>"
@@ -363,7 +363,7 @@ Public Class GRCPriceList
         myField = localFields.newField
         With myField
             .Name = "GRCURRENCY"
-            .FType = SAFDataType.DATA_GROUP
+            .FType = SAFDataType.SAFObject
             .LinkObject = "GRCURRENCY"
             .LinkAttributes = LinkAttributeEnum.LINK_LAZY_INIT
             .LinkQuery = "ID=<?>"

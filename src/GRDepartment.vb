@@ -124,7 +124,7 @@ Public Class GRDepartment
             fld = .newField()
             With fld
                 .Name = "ID"
-                .FType = SAFDataType.SAFLong
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFCanBeNull) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFCanBeNull) = True
                 .IndexType = IndexTypeEnum.SAFPrimaryIndex
@@ -133,7 +133,7 @@ Public Class GRDepartment
             fld = .newField()
             With fld
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.SAFInteger
+                .FType = SAFDataType.SAFLong
                 .Attributes(ISAFFieldAttributeEnum.SAFCanBeNull) = True
             End With
             .Add(fld)
@@ -203,7 +203,7 @@ Public Class GRDepartment
             fld = .newField()
             With fld
                 .Name = "IDBRACCOUNT"
-                .FType = SAFDataType.SAFLong
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFHasProperty) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFRelation) = True
             End With

@@ -162,7 +162,7 @@ Public Class GRDepartmentCat
             newField = .newField
             With newField
                 .Name = "ID"
-                .FType = SAFDataType.sysIDFTYPELONG
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.sysFLDREQUIRED) = True
                 .Attributes(ISAFFieldAttributeEnum.sysFLDUPDATABLE) = True
                 .IndexType = IndexTypeEnum.SAFPrimaryIndex
@@ -173,7 +173,7 @@ Public Class GRDepartmentCat
             newField = .newField
             With newField
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.sysIDFTYPECONST
+                .FType = SAFDataType.SAFLong
                 .Attributes(ISAFFieldAttributeEnum.sysFLDUPDATABLE) = True
             End With
             .Add(newField)
@@ -182,7 +182,7 @@ Public Class GRDepartmentCat
             newField = .newField
             With newField
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType.sysIDFTYPESTR
+                .FType = SAFDataType.SAFChar
                 .Size = 1
                 .Attributes(ISAFFieldAttributeEnum.sysFLDBROWSABLE) = True
             End With
@@ -192,7 +192,7 @@ Public Class GRDepartmentCat
             newField = .newField
             With newField
                 .Name = "TS"
-                .FType = SAFDataType.sysIDFTYPEDATE
+                .FType = SAFDataType.SAFDateTime
                 .Attributes(ISAFFieldAttributeEnum.sysFLDUPDATABLE) = True
             End With
             .Add(newField)
@@ -201,7 +201,7 @@ Public Class GRDepartmentCat
             newField = .newField
             With newField
                 .Name = "NAME"
-                .FType = SAFDataType.sysIDFTYPESTR
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sysFLDINDEXABLE) = True
                 .Attributes(ISAFFieldAttributeEnum.sysFLDBROWSABLE) = True
@@ -213,7 +213,7 @@ Public Class GRDepartmentCat
             newField = .newField
             With newField
                 .Name = "DXCODE"
-                .FType = SAFDataType.sysIDFTYPESTR
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sysFLDINDEXABLE) = True
                 .Attributes(ISAFFieldAttributeEnum.sysFLDBROWSABLE) = True
@@ -227,7 +227,7 @@ Public Class GRDepartmentCat
             newField = .newField
             With newField
                 .Name = "CODE"
-                .FType = SAFDataType.sysIDFTYPESTR
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sysFLDINDEXABLE) = True
                 .Attributes(ISAFFieldAttributeEnum.sysFLDBROWSABLE) = True
@@ -239,7 +239,7 @@ Public Class GRDepartmentCat
             newField = .newField
             With newField
                 .Name = "CATEGORY"
-                .FType = SAFDataType.sysIDFTYPESTR
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sysFLDINDEXABLE) = True
                 .Attributes(ISAFFieldAttributeEnum.sysFLDBROWSABLE) = True
@@ -252,7 +252,7 @@ Public Class GRDepartmentCat
                 ' Related rows are those whose IDGRDEPARTMENTCAT matches. The link property pairs
                 ' that column with this object's ID.
                 .Name = "GRDEPARTMENTCATREL"
-                .FType = SAFDataType.sysIDFTYPELINK
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "GRDEPARTMENTCATREL"
                 .LinkAttributes = LinkAttributeEnum.sysLINKATTBROWSABLE + LinkAttributeEnum.sysLINKATTEXTERNAL + LinkAttributeEnum.sysLINKATTUPDATABLE
                 .LinkQuery = "IDGRDEPARTMENTCAT=<?>"

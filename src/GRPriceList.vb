@@ -198,7 +198,7 @@ Partial Public Class GRPriceList
             pField = .newField
             With pField
                 .Name = "ID"
-                .FType = SAFDataType.SAFDWord
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFReadOnly) = True
                 .IndexType = IndexTypeEnum.SAFPrimaryIndex
@@ -207,7 +207,7 @@ Partial Public Class GRPriceList
             pField = .newField
             With pField
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.SAFInteger
+                .FType = SAFDataType.SAFLong
                 .Attributes(ISAFFieldAttributeEnum.SAFReadOnly) = True
             End With
             .Add(pField)
@@ -287,7 +287,7 @@ Partial Public Class GRPriceList
             pField = .newField
             With pField
                 .Name = "IDGRCURRENCY"
-                .FType = SAFDataType.SAFDWord
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFReadOnly) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -295,7 +295,7 @@ Partial Public Class GRPriceList
             pField = .newField
             With pField
                 .Name = "IDFIRST"
-                .FType = SAFDataType.SAFDWord
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFReadOnly) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex

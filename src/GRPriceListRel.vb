@@ -65,7 +65,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "ID"
-                .FType = SAFDataType.SQL_INTEGER
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SYS_ALLOWNULL) = True
                 .Attributes(ISAFFieldAttributeEnum.SYS_TEXTSEARCH) = True
                 .IndexType = IndexTypeEnum.SAFPrimaryIndex
@@ -75,7 +75,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.SQL_BINARY
+                .FType = SAFDataType.SAFLong
                 .Attributes(ISAFFieldAttributeEnum.SYS_TEXTSEARCH) = True
             End With
             .Add(n)
@@ -83,7 +83,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "PRICECUT"
-                .FType = SAFDataType.SQL_CURRENCY
+                .FType = SAFDataType.SAFCurrency
                 .Attributes(ISAFFieldAttributeEnum.SYS_TOTALIZE) = True
             End With
             .Add(n)
@@ -91,7 +91,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "PRICE"
-                .FType = SAFDataType.SQL_CURRENCY
+                .FType = SAFDataType.SAFCurrency
                 .Attributes(ISAFFieldAttributeEnum.SYS_TOTALIZE) = True
             End With
             .Add(n)
@@ -99,7 +99,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "OLDPRICE"
-                .FType = SAFDataType.SQL_CURRENCY
+                .FType = SAFDataType.SAFCurrency
                 .Attributes(ISAFFieldAttributeEnum.SYS_TOTALIZE) = True
             End With
             .Add(n)
@@ -107,7 +107,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "NEWPRICE"
-                .FType = SAFDataType.SQL_CURRENCY
+                .FType = SAFDataType.SAFCurrency
                 .Attributes(ISAFFieldAttributeEnum.SYS_TOTALIZE) = True
             End With
             .Add(n)
@@ -115,7 +115,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "ENDDATE"
-                .FType = SAFDataType.SQL_DATE
+                .FType = SAFDataType.SAFDateTime
                 .Attributes(ISAFFieldAttributeEnum.SYS_TOTALIZE) = True
             End With
             .Add(n)
@@ -123,7 +123,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "BEGINDATE"
-                .FType = SAFDataType.SQL_DATE
+                .FType = SAFDataType.SAFDateTime
                 .Attributes(ISAFFieldAttributeEnum.SYS_TOTALIZE) = True
             End With
             .Add(n)
@@ -132,7 +132,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "IDGRARTICLE"
-                .FType = SAFDataType.SQL_INTEGER
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SYS_TEXTSEARCH) = True
                 .Attributes(ISAFFieldAttributeEnum.SYS_EXPORTABLE) = True
             End With
@@ -141,7 +141,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "IDGRUNIT"
-                .FType = SAFDataType.SQL_INTEGER
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SYS_TEXTSEARCH) = True
                 .Attributes(ISAFFieldAttributeEnum.SYS_EXPORTABLE) = True
             End With
@@ -150,7 +150,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "IDGRPRICELIST"
-                .FType = SAFDataType.SQL_INTEGER
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SYS_TEXTSEARCH) = True
                 .Attributes(ISAFFieldAttributeEnum.SYS_EXPORTABLE) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -160,7 +160,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "GRARTICLE"
-                .FType = SAFDataType.SQL_OBJECT
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "GRARTICLE"
                 ' Required links fetch one parent by ID. The placeholder in LinkQuery is filled
                 ' from the local field named in the link property value. Here that is IDGRARTICLE.
@@ -175,7 +175,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "GRUNIT"
-                .FType = SAFDataType.SQL_OBJECT
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "GRUNIT"
                 .LinkAttributes = LinkAttributeEnum.lkChildRequired
                 .LinkQuery = "ID=<?>"
@@ -188,7 +188,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "GRPRICELQUANTITY"
-                .FType = SAFDataType.SQL_OBJECT
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "GRPRICELQUANTITY"
                 ' This is a reverse link: it fetches every tier whose IDGRPRICELISTREL equals this
                 ' record's ID. With lkMultiLink, a record can have many quantity tiers.
@@ -203,7 +203,7 @@ Public Class GRPriceListRel
             n = .newField
             With n
                 .Name = "GRPRICELIST"
-                .FType = SAFDataType.SQL_OBJECT
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "GRPRICELIST"
                 .LinkAttributes = LinkAttributeEnum.lkChildRequired
                 .LinkQuery = "ID=<?>"

@@ -119,7 +119,7 @@ Public Class GRProjectCat
             Field = .newField
             With Field
                 .Name = "ID"
-                .FType = SAFDataType.SAF_INTEGER
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ATT_MUSTENTER) = True
                 .Attributes(ISAFFieldAttributeEnum.ATT_UNIQUE) = True
                 .IndexType = IndexTypeEnum.SAFPrimaryIndex
@@ -129,7 +129,7 @@ Public Class GRProjectCat
             Field = .newField
             With Field
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.SAF_LONG
+                .FType = SAFDataType.SAFLong
                 .Attributes(ISAFFieldAttributeEnum.ATT_UNIQUE) = True
             End With
             .Add(Field)
@@ -137,7 +137,7 @@ Public Class GRProjectCat
             Field = .newField
             With Field
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType.SAF_STRING
+                .FType = SAFDataType.SAFChar
                 .Size = 1
                 .Attributes(ISAFFieldAttributeEnum.ATT_MUSTSPECIFY) = True
             End With
@@ -146,7 +146,7 @@ Public Class GRProjectCat
             Field = .newField
             With Field
                 .Name = "TS"
-                .FType = SAFDataType.SAF_DATETIME
+                .FType = SAFDataType.SAFDateTime
                 .Attributes(ISAFFieldAttributeEnum.ATT_UNIQUE) = True
             End With
             .Add(Field)
@@ -154,7 +154,7 @@ Public Class GRProjectCat
             Field = .newField
             With Field
                 .Name = "NAME"
-                .FType = SAFDataType.SAF_STRING
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ATT_INDEX) = True
                 .Attributes(ISAFFieldAttributeEnum.ATT_MUSTSPECIFY) = True
@@ -165,7 +165,7 @@ Public Class GRProjectCat
             Field = .newField
             With Field
                 .Name = "DXCODE"
-                .FType = SAFDataType.SAF_STRING
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ATT_INDEX) = True
                 .Attributes(ISAFFieldAttributeEnum.ATT_MUSTSPECIFY) = True
@@ -176,7 +176,7 @@ Public Class GRProjectCat
             Field = .newField
             With Field
                 .Name = "CODE"
-                .FType = SAFDataType.SAF_STRING
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ATT_INDEX) = True
                 .Attributes(ISAFFieldAttributeEnum.ATT_MUSTSPECIFY) = True
@@ -187,7 +187,7 @@ Public Class GRProjectCat
             Field = .newField
             With Field
                 .Name = "CATEGORY"
-                .FType = SAFDataType.SAF_STRING
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.ATT_INDEX) = True
                 .Attributes(ISAFFieldAttributeEnum.ATT_MUSTSPECIFY) = True
@@ -197,7 +197,7 @@ Public Class GRProjectCat
             Field = .newField
             With Field
                 .Name = "IDFIRST"
-                .FType = SAFDataType.SAF_INTEGER
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.ATT_UNIQUE) = True
                 ' IDFIRST may be null for a record that has no first record. NEXT and FIRST below
                 ' join on this field.
@@ -209,7 +209,7 @@ Public Class GRProjectCat
             Field = .newField
             With Field
                 .Name = "GRPROJECTCATREL"
-                .FType = SAFDataType.SAF_RELATION
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "GRPROJECTCATREL"
                 ' Rows in GRPROJECTCATREL whose IDGRPROJECTCAT equals this ID belong to this
                 ' record and go with it on delete.
@@ -225,7 +225,7 @@ Public Class GRProjectCat
             Field = .newField
             With Field
                 .Name = "NEXT"
-                .FType = SAFDataType.SAF_RELATION
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "GRPROJECTCAT"
                 ' NEXT lists the records whose IDFIRST equals this ID, and FIRST is the one record
                 ' whose ID equals this IDFIRST, so the two links point in opposite directions over
@@ -242,7 +242,7 @@ Public Class GRProjectCat
             Field = .newField
             With Field
                 .Name = "FIRST"
-                .FType = SAFDataType.SAF_RELATION
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "GRPROJECTCAT"
                 .LinkAttributes = LinkAttributeEnum.LATT_MEMBER_RECURSIVE Or LinkAttributeEnum.LATT_USEringQuery
                 .LinkQuery = "ID=<?>"

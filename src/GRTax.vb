@@ -120,7 +120,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "ID"
-                .FType = SAFDataType.sbiLong
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeAutonumber) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeCalculated) = True
                 .IndexType = IndexTypeEnum.SAFPrimaryIndex
@@ -131,7 +131,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.sbiByte
+                .FType = SAFDataType.SAFLong
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeCalculated) = True
             End With
             .Add(field)
@@ -139,7 +139,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "RECORD_STATE"
-                .FType = SAFDataType.sbiText
+                .FType = SAFDataType.SAFChar
                 .Size = 1
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
             End With
@@ -148,7 +148,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "BACKPERCENT"
-                .FType = SAFDataType.sbiDecimal
+                .FType = SAFDataType.SAFDouble
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
             End With
             .Add(field)
@@ -156,7 +156,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "CODE"
-                .FType = SAFDataType.sbiText
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeRequired) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
@@ -168,7 +168,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "CODE_ENG"
-                .FType = SAFDataType.sbiText
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeRequired) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
@@ -178,7 +178,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "DESCRIPTION"
-                .FType = SAFDataType.sbiLongText
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
             End With
             .Add(field)
@@ -186,7 +186,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "DXCODE"
-                .FType = SAFDataType.sbiText
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeRequired) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
@@ -199,7 +199,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "E_INVOICE"
-                .FType = SAFDataType.sbiBoolean
+                .FType = SAFDataType.SAFBoolean
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
             End With
             .Add(field)
@@ -207,7 +207,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "EXPORTCODE"
-                .FType = SAFDataType.sbiText
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeRequired) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
@@ -217,7 +217,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "NAME"
-                .FType = SAFDataType.sbiText
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeRequired) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
@@ -228,7 +228,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "NAME_ENG"
-                .FType = SAFDataType.sbiText
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeRequired) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
@@ -238,7 +238,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "SAFINDEX"
-                .FType = SAFDataType.sbiText
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeRequired) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeCalculated) = True
@@ -248,7 +248,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "TAXCOMMENTP"
-                .FType = SAFDataType.sbiText
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeRequired) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
@@ -258,7 +258,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "TAXCOMMENTS"
-                .FType = SAFDataType.sbiText
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeRequired) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
@@ -268,7 +268,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "TAXPERCENT"
-                .FType = SAFDataType.sbiDecimal
+                .FType = SAFDataType.SAFDouble
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
             End With
             .Add(field)
@@ -276,7 +276,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "TAXRATES"
-                .FType = SAFDataType.sbiText
+                .FType = SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeRequired) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeSysFields) = True
@@ -286,7 +286,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "TS"
-                .FType = SAFDataType.sbiDateTime
+                .FType = SAFDataType.SAFDateTime
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeCalculated) = True
             End With
             .Add(field)
@@ -296,7 +296,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "IDTAXPAYER"
-                .FType = SAFDataType.sbiLong
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeCalculated) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeNull) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -306,7 +306,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "IDTAXCLASS"
-                .FType = SAFDataType.sbiLong
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeCalculated) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeNull) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -316,7 +316,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "IDTAXACCOUNT"
-                .FType = SAFDataType.sbiLong
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeCalculated) = True
                 .Attributes(ISAFFieldAttributeEnum.sbiFieldAttributeNull) = True
                 .IndexType = IndexTypeEnum.SAFNonUniqueIndex
@@ -329,7 +329,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "TAXPAYER"
-                .FType = SAFDataType.sbiReferenceOne
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "GRCOMPANY"
                 .LinkAttributes = LinkAttributeEnum.sbiTypeFastExecute
                 .LinkQuery = "ID=<?>"
@@ -343,7 +343,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "TAXCLASS"
-                .FType = SAFDataType.sbiReferenceOne
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "GRARTICLE"
                 .LinkAttributes = LinkAttributeEnum.sbiTypeFastExecute
                 .LinkQuery = "ID=<?>"
@@ -357,7 +357,7 @@ Public Class GRTax
             field = .newField()
             With field
                 .Name = "TAXACCOUNT"
-                .FType = SAFDataType.sbiReferenceOne
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "BRACCOUNT"
                 .LinkAttributes = LinkAttributeEnum.sbiTypeFastExecute
                 .LinkQuery = "ID=<?>"

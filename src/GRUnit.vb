@@ -136,7 +136,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "ID"
-                .FType = SAFTypeLibNET.SAFDataType.SAFINTEGER
+                .FType = SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrNotNull) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrIndexed) = True
                 .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFPrimaryIndex
@@ -147,7 +147,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "SYS_FLAGS"
-                .FType = SAFTypeLibNET.SAFDataType.SAFLONG
+                .FType = SAFTypeLibNET.SAFDataType.SAFLong
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrIndexed) = True
             End With
             pfields.Add(pfield)
@@ -156,7 +156,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "RECORD_STATE"
-                .FType = SAFTypeLibNET.SAFDataType.SAFCHARACTER
+                .FType = SAFTypeLibNET.SAFDataType.SAFChar
                 .Size = 1
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrPopulated) = True
             End With
@@ -166,7 +166,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "WHOLENUMBER"
-                .FType = SAFTypeLibNET.SAFDataType.SAFDOUBLE
+                .FType = SAFTypeLibNET.SAFDataType.SAFDouble
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrPopulated) = True
             End With
             pfields.Add(pfield)
@@ -175,7 +175,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "TS"
-                .FType = SAFTypeLibNET.SAFDataType.SAFDATETIME
+                .FType = SAFTypeLibNET.SAFDataType.SAFDateTime
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrIndexed) = True
             End With
             pfields.Add(pfield)
@@ -184,7 +184,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "SAFINDEX"
-                .FType = SAFTypeLibNET.SAFDataType.SAFCHARACTER
+                .FType = SAFTypeLibNET.SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrUnique) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrIndexed) = True
@@ -195,7 +195,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "RELATION"
-                .FType = SAFTypeLibNET.SAFDataType.SAFBIGINT
+                .FType = SAFTypeLibNET.SAFDataType.SAFBigInt
                 .DefaultValue = "1"
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrPopulated) = True
             End With
@@ -205,7 +205,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "NAME_ENG"
-                .FType = SAFTypeLibNET.SAFDataType.SAFCHARACTER
+                .FType = SAFTypeLibNET.SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrUnique) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrPopulated) = True
@@ -216,7 +216,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "NAME"
-                .FType = SAFTypeLibNET.SAFDataType.SAFCHARACTER
+                .FType = SAFTypeLibNET.SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrUnique) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrPopulated) = True
@@ -228,7 +228,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "DXCODE"
-                .FType = SAFTypeLibNET.SAFDataType.SAFCHARACTER
+                .FType = SAFTypeLibNET.SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrUnique) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrPopulated) = True
@@ -240,7 +240,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "CODE_ENG"
-                .FType = SAFTypeLibNET.SAFDataType.SAFCHARACTER
+                .FType = SAFTypeLibNET.SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrUnique) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrPopulated) = True
@@ -251,7 +251,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "CODE"
-                .FType = SAFTypeLibNET.SAFDataType.SAFCHARACTER
+                .FType = SAFTypeLibNET.SAFDataType.SAFChar
                 .Size = 127
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrUnique) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrPopulated) = True
@@ -263,7 +263,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "IDFIRST"
-                .FType = SAFTypeLibNET.SAFDataType.SAFINTEGER
+                .FType = SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrIndexed) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFAttrForeignKey) = True
                 .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFNonUniqueIndex
@@ -277,7 +277,7 @@ Public Class GRUnit
             ' object (Name) with the field here (Value).
             With pfield
                 .Name = "NEXT"
-                .FType = SAFTypeLibNET.SAFDataType.SAFApplicationData
+                .FType = SAFTypeLibNET.SAFDataType.SAFObject
                 .LinkObject = "GRUNIT"
                 .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAFLinkTypeOneToMany
                 .LinkQuery = "IDFIRST=<?>"
@@ -292,7 +292,7 @@ Public Class GRUnit
             pfield = pfields.newField
             With pfield
                 .Name = "FIRST"
-                .FType = SAFTypeLibNET.SAFDataType.SAFApplicationData
+                .FType = SAFTypeLibNET.SAFDataType.SAFObject
                 .LinkObject = "GRUNIT"
                 .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAFLinkTypeManyToOne
                 .LinkQuery = "ID=<?>"

@@ -141,7 +141,7 @@ Public Class GRProject
         dbField = objOwnFields.newField()
         With dbField
             .Name = "ID"
-            .FType = SAFDataType.saDTLongInteger
+            .FType = SAFDataType.SAFInteger
             ' ID is filled automatically and is both the primary and the clustered index, as
             ' listed under saIndexes.
             .Attributes(ISAFFieldAttributeEnum.saFDAutoUpdate) = True
@@ -152,14 +152,14 @@ Public Class GRProject
         dbField = objOwnFields.newField()
         With dbField
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.saDTInteger
+            .FType = SAFDataType.SAFLong
             .Attributes(ISAFFieldAttributeEnum.saFDSystemField) = True
         End With
         objOwnFields.Add(dbField)
         dbField = objOwnFields.newField()
         With dbField
             .Name = "RECORD_STATE"
-            .FType = SAFDataType.saDTString
+            .FType = SAFDataType.SAFChar
             .Size = 1
             .Attributes(ISAFFieldAttributeEnum.saFDBlankValue) = True
         End With
@@ -167,14 +167,14 @@ Public Class GRProject
         dbField = objOwnFields.newField()
         With dbField
             .Name = "TS"
-            .FType = SAFDataType.saDTDateTime
+            .FType = SAFDataType.SAFDateTime
             .Attributes(ISAFFieldAttributeEnum.saFDSystemField) = True
         End With
         objOwnFields.Add(dbField)
         dbField = objOwnFields.newField()
         With dbField
             .Name = "NAME"
-            .FType = SAFDataType.saDTString
+            .FType = SAFDataType.SAFChar
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.saFDNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.saFDBlankValue) = True
@@ -184,7 +184,7 @@ Public Class GRProject
         dbField = objOwnFields.newField()
         With dbField
             .Name = "EXPORTCODE"
-            .FType = SAFDataType.saDTString
+            .FType = SAFDataType.SAFChar
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.saFDNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.saFDBlankValue) = True
@@ -193,7 +193,7 @@ Public Class GRProject
         dbField = objOwnFields.newField()
         With dbField
             .Name = "DXCODE"
-            .FType = SAFDataType.saDTString
+            .FType = SAFDataType.SAFChar
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.saFDNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.saFDBlankValue) = True
@@ -203,7 +203,7 @@ Public Class GRProject
         dbField = objOwnFields.newField()
         With dbField
             .Name = "CODE"
-            .FType = SAFDataType.saDTString
+            .FType = SAFDataType.SAFChar
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.saFDNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.saFDBlankValue) = True
@@ -213,7 +213,7 @@ Public Class GRProject
         dbField = objOwnFields.newField()
         With dbField
             .Name = "CATEGORY"
-            .FType = SAFDataType.saDTString
+            .FType = SAFDataType.SAFChar
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.saFDNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.saFDBlankValue) = True
@@ -222,7 +222,7 @@ Public Class GRProject
         dbField = objOwnFields.newField()
         With dbField
             .Name = "IDGRCOMPANY"
-            .FType = SAFDataType.saDTLongInteger
+            .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.saFDSystemField) = True
             ' IDGRCOMPANY is the parent key. The GRCOMPANY link below reads its value through
             ' LinkProperty.
@@ -232,7 +232,7 @@ Public Class GRProject
         dbField = objOwnFields.newField()
         With dbField
             .Name = "GRCOMPANY"
-            .FType = SAFDataType.saDTLink
+            .FType = SAFDataType.SAFObject
             .LinkObject = "GRCOMPANY"
             .LinkAttributes = LinkAttributeEnum.saLink11
             ' The placeholder in the link query is filled from the field named in
@@ -248,7 +248,7 @@ Public Class GRProject
         dbField = objOwnFields.newField()
         With dbField
             .Name = "GRPROJECTCATREL"
-            .FType = SAFDataType.saDTLink
+            .FType = SAFDataType.SAFObject
             .LinkObject = "GRPROJECTCATREL"
             ' Only this link carries saAutoDelete. GRCOMMENT is a member relation without it, and
             ' GDOCUMENT is neither.
@@ -263,7 +263,7 @@ Public Class GRProject
         dbField = objOwnFields.newField()
         With dbField
             .Name = "GRCOMMENT"
-            .FType = SAFDataType.saDTLink
+            .FType = SAFDataType.SAFObject
             .LinkObject = "GRCOMMENT"
             .LinkAttributes = LinkAttributeEnum.saLink1N Or LinkAttributeEnum.saMemberrelation
             .LinkQuery = "IDGRPROJECT=<?>"
@@ -276,7 +276,7 @@ Public Class GRProject
         dbField = objOwnFields.newField()
         With dbField
             .Name = "GDOCUMENT"
-            .FType = SAFDataType.saDTLink
+            .FType = SAFDataType.SAFObject
             .LinkObject = "GDOCUMENT"
             .LinkAttributes = LinkAttributeEnum.saLink1N
             .LinkQuery = "IDGRPROJECT=<?>"

@@ -25,79 +25,20 @@ Namespace SAFTypeLibNET
     Public Enum SAFDataType
         ' text
         SAFChar = 1
-        SAFCHARACTER = 1
-        SAF_STRING = 1
-        SDT_TEXT = 1
-        saDTString = 1
-        saString = 1
-        sbiText = 1
-        sysIDFTYPESTR = 1
-        xSDTVarchar = 1
-        sbiLongText = 1
-        SAFDataType_String = 1
-        SAFDataType_Memo = 1
+        SAFMemo = 1
         ' whole number
-        saDTInteger = 2
-        saDTLongInteger = 2
-        SAFBIGINT = 2
-        SAFByte = 2
-        SAFDWord = 2
         SAFInteger = 2
-        saFlags = 2
-        SAFLONG = 2
-        SAF_INTEGER = 2
-        SAF_LONG = 2
-        saInteger = 2
-        saInteger64 = 2
-        sbiByte = 2
-        sbiLong = 2
-        SDT_BITMASK = 2
-        SDT_INT = 2
-        SQL_BINARY = 2
-        SQL_INTEGER = 2
-        sysIDFTYPECONST = 2
-        sysIDFTYPELONG = 2
-        xSDTInt32 = 2
-        xSDTInteger = 2
-        SAFDataType_Integer = 2
-        SAFDataType_Long = 2
+        SAFLong = 2
+        SAFBigInt = 2
         ' decimal
         SAFDouble = 3
-        sbiDecimal = 3
-        SQL_CURRENCY = 3
-        xSDTBig = 3
-        SAFDataType_Money = 3
-        SAFDataType_Single = 3
+        SAFCurrency = 3
         ' yes/no
-        SAFBOOLEAN = 4
-        sbiBoolean = 4
-        SAFDataType_Boolean = 4
+        SAFBoolean = 4
         ' date
-        saDTDateTime = 5
-        SAFDATE = 5
         SAFDateTime = 5
-        SAF_DATETIME = 5
-        saTimeStamp = 5
-        sbiDateTime = 5
-        SDT_TIMESTAMP = 5
-        SQL_DATE = 5
-        sysIDFTYPEDATE = 5
-        xSDTDate = 5
-        SAFDataType_Date = 5
         ' link to another object
-        DATA_GROUP = 6
-        saDTLink = 6
-        saExpandable = 6
-        SAFApplicationData = 6
-        SAFLink = 6
         SAFObject = 6
-        SAF_RELATION = 6
-        sbiReferenceOne = 6
-        SDT_OBJECT = 6
-        SQL_OBJECT = 6
-        sysIDFTYPELINK = 6
-        xSDTFieldLink = 6
-        SAFDataType_SAFObject = 6
     End Enum
 
     Public Enum ISAFFieldAttributeEnum

@@ -60,7 +60,7 @@ Namespace SAFTypeLibNET
 
         Friend ReadOnly Property IsLink As Boolean
             Get
-                Return FType = SAFDataType.SAFLink
+                Return FType = SAFDataType.SAFObject
             End Get
         End Property
 

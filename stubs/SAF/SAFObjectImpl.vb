@@ -83,7 +83,7 @@ Namespace SAFTypeLibNET
             Select Case type
                 Case SAFDataType.SAFChar : Return "TEXT DEFAULT ''"
                 Case SAFDataType.SAFDouble : Return "REAL DEFAULT 0"
-                Case SAFDataType.SAFDate : Return "TEXT"
+                Case SAFDataType.SAFDateTime : Return "TEXT"
                 Case Else : Return "INTEGER DEFAULT 0"
             End Select
         End Function
@@ -115,7 +115,7 @@ Namespace SAFTypeLibNET
         Private Shared Function FromDb(ByVal value As Object, ByVal f As SAFField) As Object
             If f Is Nothing OrElse IsDBNull(value) Then Return value
             Select Case f.FType
-                Case SAFDataType.SAFDate : Return Date.Parse(CStr(value), Globalization.CultureInfo.InvariantCulture)
+                Case SAFDataType.SAFDateTime : Return Date.Parse(CStr(value), Globalization.CultureInfo.InvariantCulture)
                 Case SAFDataType.SAFBoolean : Return CLng(value) <> 0
                 Case SAFDataType.SAFChar : Return CStr(value)
                 Case Else : Return value
@@ -132,7 +132,7 @@ Namespace SAFTypeLibNET
             Select Case f.FType
                 Case SAFDataType.SAFChar : Return CStr(value)
                 Case SAFDataType.SAFBoolean : Return CBool(value)
-                Case SAFDataType.SAFDate : Return CDate(value)
+                Case SAFDataType.SAFDateTime : Return CDate(value)
                 Case SAFDataType.SAFDouble : Return If(TypeOf value Is Date, CDate(value).ToOADate(), CDbl(value))
                 Case Else : Return CLng(value)
             End Select
@@ -168,7 +168,7 @@ Namespace SAFTypeLibNET
             If f.DefaultValue IsNot Nothing Then Return Coerce(f.DefaultValue, f)
             Select Case f.FType
                 Case SAFDataType.SAFChar : Return ""
-                Case SAFDataType.SAFDate : Return DBNull.Value
+                Case SAFDataType.SAFDateTime : Return DBNull.Value
                 Case Else : Return Coerce(0, f)
             End Select
         End Function
