@@ -33,7 +33,7 @@ Public Class DRStore
             ' A null or empty Code fails. A Code made only of spaces passes this check.
             If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
                 ' Both parts are translated separately and joined with no separator in between.
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", 2, 1) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", 2, 1)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault)
                 Return False
             End If
             Return True
@@ -63,7 +63,7 @@ Public Class DRStore
         Next
         ' The audit entry is written only when GetAudit returns 4. It is written whether or not
         ' any merge succeeded.
-        If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, 4) = 4 Then
+        If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
             Dim tmpTargetID As Integer = 0
             ' A TargetID that does not parse as an integer leaves tmpTargetID at 0. Because it is
             ' an Integer, only digits reach the SQL text.
@@ -72,7 +72,7 @@ Public Class DRStore
             ' The log entry needs the target's Code, so no entry is written when no row matches
             ' the ID.
             If Not tmpOb.EOF Then
-                mSAFConnect.WriteLog(LogActionEnum.LogActionSave, Me.SAFType, ParamsValue(params, "TargetID"), Me.SAFType & " Aggregated/Updated", tmpOb.Field("code"), 0)
+                mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.SAFType, ParamsValue(params, "TargetID"), Me.SAFType & " Aggregated/Updated", tmpOb.Field("code"), 0)
             End If
         End If
         Return res
@@ -325,7 +325,7 @@ Public Class DRStore
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.saFindFirst) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 

@@ -32,12 +32,12 @@ Partial Public Class GRArticle
             If mData.EOF Then Return True
 
             If IsDBNull(mData.Field("Code")) OrElse (mData.Field("Code") = "") Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAF_Language_SERB_LAT, SAFLanguageEnum.SAF_Language_ENG) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAF_Language_SERB_LAT, SAFLanguageEnum.SAF_Language_ENG)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault)
                 Return False
             End If
 
             If IsDBNull(mData.Field("Name")) OrElse (mData.Field("Name") = "") Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Name", SAFLanguageEnum.SAF_Language_SERB_LAT, SAFLanguageEnum.SAF_Language_ENG) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAF_Language_SERB_LAT, SAFLanguageEnum.SAF_Language_ENG)
+                mErrorDescription = mSAFConnect.Parent.Translate("Name", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault)
                 Return False
             End If
             Return True
@@ -82,10 +82,10 @@ If (id <> 0) Then
 	End If
 End If
 Next
-If mSAFConnect.GetAudit(0, "REGISTER", ISAFObjectImpl_SAFType, 0, 4) = 4 Then
-Dim S As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObjectImpl_SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.SAFFastRecordSet)
+If mSAFConnect.GetAudit(0, "REGISTER", ISAFObjectImpl_SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
+Dim S As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObjectImpl_SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.saReadOnly)
 If Not S.EOF Then
-	mSAFConnect.WriteLog(LogActionEnum.SAF_LA_UPDATE, ISAFObjectImpl_SAFType, ParamsValue(params, "TargetID"), ISAFObjectImpl_SAFType & " Aggregated/Updated", S.Field("code"), 0)
+	mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, ISAFObjectImpl_SAFType, ParamsValue(params, "TargetID"), ISAFObjectImpl_SAFType & " Aggregated/Updated", S.Field("code"), 0)
 End If
 End If
 
@@ -128,7 +128,7 @@ End Function
                 Dim ret As String = sObj.Execute("ParseFields", pPom, 0)
                 If Err.Number <> 0 Then
                     Err.Clear()
-                    sObj = mSAFConnect.Parent.InitObject("GRArticle", "", filterF, "ID", SAFRecordSetType.SAFFastRecordSet)
+                    sObj = mSAFConnect.Parent.InitObject("GRArticle", "", filterF, "ID", SAFRecordSetType.saReadOnly)
                     Do While Not sObj.EOF
                         filter = filter & "," & CStr(sObj.Field("ID"))
                         sObj.NextRec()
@@ -1088,7 +1088,7 @@ End Function
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObjectImpl_Find(ByVal VFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObjectImpl_Find(ByVal VFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFirst) As Boolean Implements ISAFObject.Find
         Return mData.Find(VFind, direction)
     End Function
 

@@ -93,7 +93,7 @@ Public Class GRArticleCat
         If ResultOK Then
             ' The log entry is written only when this audit lookup returns 4. With any other
             ' result the merge still reports success and nothing is logged.
-            If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
+            If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
                 Dim data As ISAFObject = mSAFConnect.Parent.InitObject( _
                     "SELECT Code FROM " + ISAFObject_SAFType + " WHERE ID=" & _
                     CInt(SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)

@@ -39,7 +39,7 @@ Public Class GRArticlePriceCat
 			' A missing Code (DBNull) and an empty Code are both rejected. The message is the
 			' translated field name followed by the translated mandatory-value text.
 			If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
-				mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAF_LN_CURRENT, SAFLanguageEnum.SAF_LN_DEFAULT) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAF_LN_CURRENT, SAFLanguageEnum.SAF_LN_DEFAULT)
+				mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault)
 				Return False
 			End If
 
@@ -302,7 +302,7 @@ Public Class GRArticlePriceCat
 		Return mData.Requery(memberQuery, deep, localQuery)
 	End Function
 
-	Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAF_FD_DEFAULT) As Boolean Implements ISAFObject.Find
+	Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFirst) As Boolean Implements ISAFObject.Find
 		Return mData.Find(vFind, direction)
 	End Function
 

@@ -41,7 +41,7 @@ Public Class GRBarCode
 			If mData.EOF Then Return True
 			' Both a database null and an empty string are rejected.
 			If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
-				mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.xELSessionLanguage, SAFLanguageEnum.xELTable) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.xELSessionLanguage, SAFLanguageEnum.xELTable)
+				mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault)
 				Return False
 			End If
 
@@ -67,13 +67,13 @@ Public Class GRBarCode
 		Next
 		If AggRes Then
 			' The log entry is written only when the audit setting for this type returns 4.
-			If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, 4) = 4 Then
+			If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
 				' CInt forces TargetID to a number before it goes into the SQL text, so a
 				' non-numeric value throws instead of changing the query.
-				Dim work As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.xRSReadOnly)
+				Dim work As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.saReadOnly)
 				' A missing target record skips the log, but the merge still reports True.
 				If Not work.EOF Then
-					mSAFConnect.WriteLog(LogActionEnum.xALInfo, Me.SAFType, CType(ParamsValue(params, "TargetID"), Integer), Me.SAFType & " Aggregated/Updated", CType(work.Field("code"), String), 0)
+					mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.SAFType, CType(ParamsValue(params, "TargetID"), Integer), Me.SAFType & " Aggregated/Updated", CType(work.Field("code"), String), 0)
 				End If
 			End If
 			Return True
@@ -308,7 +308,7 @@ Public Class GRBarCode
 		Return mData.Requery(memberQuery, deep, localQuery)
 	End Function
 
-	Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.xFDFirst) As Boolean Implements ISAFObject.Find
+	Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFirst) As Boolean Implements ISAFObject.Find
 		Return mData.Find(vFind, direction)
 	End Function
 

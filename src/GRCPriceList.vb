@@ -34,7 +34,7 @@ Public Class GRCPriceList
         Dim DateInit As Date
         Dim i As ISAFObject
         ' A static recordset is enough here because the rows are only read forward.
-        i = mSAFConnect.Parent.InitObject("SELECT AccYearBegin FROM BRAccountingYear ORDER BY AccYearBegin DESC", "", "", "", SAFRecordSetType.RS_STATIC)
+        i = mSAFConnect.Parent.InitObject("SELECT AccYearBegin FROM BRAccountingYear ORDER BY AccYearBegin DESC", "", "", "", SAFRecordSetType.saReadOnly)
         With i
             If Not .EOF Then
                 .NextRec
@@ -75,7 +75,7 @@ Public Class GRCPriceList
             ' Code must be neither Null nor empty. The message joins the translated field name
             ' with the translated rule.
             If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.ENU, SAFLanguageEnum.DEFAULT_LANGUAGE) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.ENU, SAFLanguageEnum.DEFAULT_LANGUAGE)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault)
                 Return False
             End If
 
@@ -109,10 +109,10 @@ Public Class GRCPriceList
             ' The log entry is written only when all merges succeeded and the audit level for this
             ' type is 4. It records the target's Code, and nothing is logged if that record is not
             ' found.
-            If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
-                i = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CInt(SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.RS_KEYSET)
+            If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
+                i = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CInt(SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
                 If Not i.EOF Then
-                    mSAFConnect.WriteLog(LogActionEnum.ACTION_CODE, ISAFObject_SAFType, CInt(SAFServFunctions.ParamsValue(params, "TargetID")), ISAFObject_SAFType & " Aggregated/Updated", i.Field("code"), 0)
+                    mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, ISAFObject_SAFType, CInt(SAFServFunctions.ParamsValue(params, "TargetID")), ISAFObject_SAFType & " Aggregated/Updated", i.Field("code"), 0)
                 End If
             End If
             Return True
@@ -467,7 +467,7 @@ Public Class GRCPriceList
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFirst) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 

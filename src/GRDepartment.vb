@@ -40,8 +40,8 @@ Public Class GRDepartment
             ' OrElse keeps the empty-string comparison away from DBNull values. Option Compare
             ' Text makes string comparisons in this file case-insensitive.
             If IsDBNull(mData.Field("Code")) OrElse mData.Field("Code") = "" Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLangCurrent, SAFLanguageEnum.SAFLangEnglish) & _
-                                    mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLangCurrent, SAFLanguageEnum.SAFLangEnglish)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault) & _
+                                    mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault)
                 Return False
             End If
             Return True
@@ -80,7 +80,7 @@ Public Class GRDepartment
                 ' No log entry is written when the target record is missing, but the method still
                 ' returns True.
                 If Not rs.EOF Then
-                    mSAFConnect.WriteLog(LogActionEnum.SAFLogUpdate, SAFType, SAFServFunctions.ParamsValue(params, "TargetID"),
+                    mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, SAFType, SAFServFunctions.ParamsValue(params, "TargetID"),
                                SAFType & " Aggregated/Updated", rs.Field("code"))
                 End If
             End If
@@ -378,7 +378,7 @@ Public Class GRDepartment
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.FindNext) As Boolean Implements ISAFObject.Find
+    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFirst) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 

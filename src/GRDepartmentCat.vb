@@ -76,7 +76,7 @@ Public Class GRDepartmentCat
                             & vbCrLf & "      and A.ID" & tn & " in (select ID" & tn & " from " & tn & "CatRel where ID" & tn & "Cat=" _
                             & CType(mData.field("ID"), String) & ")" _
                             & vbCrLf & "group by A.ID" & tn & ", B.Category" _
-                            & vbCrLf & "having Count(*)>1", "", "", "", SAFRecordSetType.sysADORECORDSET)
+                            & vbCrLf & "having Count(*)>1", "", "", "", SAFRecordSetType.saReadOnly)
                 If Not objectRS.EOF Then
                     mErrorDescription = mSAFConnect.Parent.Translate("Err_CatName") _
                        & " " & mSAFConnect.Parent.Translate("Err_CatRel")
@@ -110,11 +110,11 @@ Public Class GRDepartmentCat
         Next
 
         If cOK = True Then
-            If mSAFConnect.GetAudit(0, "REGISTER", SAFType, 0, LogLevel.sysLOGLEVELFULL) = LogLevel.sysLOGLEVELFULL Then
-                objSAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" & CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.sysADORECORDSET)
+            If mSAFConnect.GetAudit(0, "REGISTER", SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
+                objSAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" & CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
                 ' If TargetID matches no row, nothing is logged, but the result is still True.
                 If Not objSAFObject.EOF Then
-                    mSAFConnect.WriteLog(LogActionEnum.sysLOGACTIONUPDATE, SAFType, CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), SAFType & " Aggregated/Updated", CStr(objSAFObject.field("code")))
+                    mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, SAFType, CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), SAFType & " Aggregated/Updated", CStr(objSAFObject.field("code")))
                 End If
             End If
             AggregateRecords = True
@@ -355,7 +355,7 @@ Public Class GRDepartmentCat
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.sysFINDTOP) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFirst) As Boolean Implements ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 

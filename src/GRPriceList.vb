@@ -29,7 +29,7 @@ Partial Public Class GRPriceList
         ' Years are read newest first and the cursor is moved to the third one. The cutoff is one
         ' day after that year's begin, so only documents dated on or before the begin day of the
         ' third-newest year lose the link, and documents in the two newest years keep it.
-        oDataTmp = mSAFConnect.Parent.InitObject("SELECT AccYearBegin FROM BRAccountingYear ORDER BY AccYearBegin DESC", "", "", "", SAFRecordSetType.SAFReadOnly)
+        oDataTmp = mSAFConnect.Parent.InitObject("SELECT AccYearBegin FROM BRAccountingYear ORDER BY AccYearBegin DESC", "", "", "", SAFRecordSetType.saReadOnly)
         With oDataTmp
             If Not (.EOF) Then
                 .NextRec()
@@ -69,7 +69,7 @@ Partial Public Class GRPriceList
             ' With no current row there is nothing to check, and the record passes.
             If mData.EOF Then Return True
             If IsDBNull(mData.Field("Code")) OrElse CType(mData.Field("Code"), String) = "" Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", 2, 1) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", 2, 1)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault)
                 Return False
             End If
             ' A nonzero IDFIRST means the list has a parent. Only a direct loop is rejected here,
@@ -79,7 +79,7 @@ Partial Public Class GRPriceList
                 Dim oDataTmp As ISAFObject
                 oDataTmp = mSAFConnect.Parent.InitObject("GRPriceList", "", "ID=" & CType(mData.Field("IDFirst"), String), "", SAFRecordSetType.SAFReadWrite)
                 If Not (oDataTmp.EOF) AndAlso CInt(oDataTmp.Field("IDFirst")) = CInt(mData.Field("ID")) Then
-                    mErrorDescription = mSAFConnect.Parent.Translate("Err_RelationObject", 2, 1) & mSAFConnect.Parent.Translate("GRPriceList", 2, 1)
+                    mErrorDescription = mSAFConnect.Parent.Translate("Err_RelationObject", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault) & mSAFConnect.Parent.Translate("GRPriceList", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault)
                     Return False
                 End If
                 oDataTmp = Nothing
@@ -103,11 +103,11 @@ Partial Public Class GRPriceList
         ' The log entry is written only when every merge succeeded and the audit level for
         ' REGISTER is 4. It names TargetID and the Code read back for it.
         If bSuccess Then
-            If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType) = 4 Then
+            If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType) = SAFAuditEnum.SAFAuditFull Then
                 Dim oData As ISAFObject
-                oData = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CInt(Mellaria.SAF.ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.SAFForwardOnly)
+                oData = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CInt(Mellaria.SAF.ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
                 If Not (oData.EOF) Then
-                    mSAFConnect.WriteLog(LogActionEnum.SAFEdited, Me.SAFType, Mellaria.SAF.ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"), Me.SAFType & " Aggregated/Updated", CType(oData.Field("code"), String), 0)
+                    mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.SAFType, Mellaria.SAF.ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"), Me.SAFType & " Aggregated/Updated", CType(oData.Field("code"), String), 0)
                 End If
             End If
             Return True
@@ -526,7 +526,7 @@ Partial Public Class GRPriceList
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFirst) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 

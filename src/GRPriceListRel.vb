@@ -297,7 +297,7 @@ Public Class GRPriceListRel
     End Function
 
     Private Function Find(ByVal vFind As String, _
-        Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.FindDown) As Boolean Implements ISAFObject.Find
+        Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFirst) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 

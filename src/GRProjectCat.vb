@@ -34,7 +34,7 @@ Public Class GRProjectCat
                 ' valid.
                 ISAFObject_IsValid = True
             ElseIf IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAF_LANG_VB, SAFLanguageEnum.SAF_LANG_On) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAF_LANG_VB, SAFLanguageEnum.SAF_LANG_On)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault)
                 ISAFObject_IsValid = False
             Else
                 Dim defClass As ISAFObject
@@ -47,9 +47,9 @@ Public Class GRProjectCat
                     ' category and also to another category with the same trimmed Category text; a
                     ' row found means a duplicate. Quotes in the category are doubled before being
                     ' placed in the SQL literal.
-                    defClass = mSAFConnect.Parent.InitObject("select top 1 A.ID" & ClassName & ", B.Category" & vbCrLf & "from " & ClassName & "CatRel A with (nolock) inner join " & ClassName & "Cat B with (nolock) on A.ID" & ClassName & "Cat=B.ID" & vbCrLf & "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & "      and A.ID" & ClassName & " in (select ID" & ClassName & " from " & ClassName & "CatRel where ID" & ClassName & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & "group by A.ID" & ClassName & ", B.Category" & vbCrLf & "having Count(*)>1", "", "", "", SAFRecordSetType.SAF_RS_Cursor)
+                    defClass = mSAFConnect.Parent.InitObject("select top 1 A.ID" & ClassName & ", B.Category" & vbCrLf & "from " & ClassName & "CatRel A with (nolock) inner join " & ClassName & "Cat B with (nolock) on A.ID" & ClassName & "Cat=B.ID" & vbCrLf & "where B.Category=N'" & Replace(Trim(mData.Field("Category")), "'", "''") & "'" & vbCrLf & "      and A.ID" & ClassName & " in (select ID" & ClassName & " from " & ClassName & "CatRel where ID" & ClassName & "Cat=" & CStr(mData.Field("ID")) & ")" & vbCrLf & "group by A.ID" & ClassName & ", B.Category" & vbCrLf & "having Count(*)>1", "", "", "", SAFRecordSetType.saReadOnly)
                     If Not defClass.EOF Then
-                        mErrorDescription = mSAFConnect.Parent.Translate("Err_CatName", SAFLanguageEnum.SAF_LANG_VB, SAFLanguageEnum.SAF_LANG_On) & " " & mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.SAF_LANG_VB, SAFLanguageEnum.SAF_LANG_On)
+                        mErrorDescription = mSAFConnect.Parent.Translate("Err_CatName", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault) & " " & mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault)
                         Return False
                     End If
                 End If
@@ -80,9 +80,9 @@ Public Class GRProjectCat
         ' register returns 4. It is logged against the separate TargetID parameter and not against
         ' the merged IDs.
         If returnValue Then
-            If mSAFConnect.GetAudit(0, "REGISTER", Me.ISAFObject_SAFType, 0, 4) = 4 Then
-                alog = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.ISAFObject_SAFType & " WHERE ID=" & CInt(SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.SAF_RS_Cursor)
-                If Not alog.EOF Then mSAFConnect.WriteLog(LogActionEnum.SAF_LOG_Update, Me.ISAFObject_SAFType, SAFServFunctions.ParamsValue(params, "TargetID"), Me.ISAFObject_SAFType & " Aggregated/Updated", alog.Field("code"), 0)
+            If mSAFConnect.GetAudit(0, "REGISTER", Me.ISAFObject_SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
+                alog = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.ISAFObject_SAFType & " WHERE ID=" & CInt(SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
+                If Not alog.EOF Then mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.ISAFObject_SAFType, SAFServFunctions.ParamsValue(params, "TargetID"), Me.ISAFObject_SAFType & " Aggregated/Updated", alog.Field("code"), 0)
             End If
             AggregateRecords = True
         Else
@@ -375,7 +375,7 @@ Public Class GRProjectCat
 #End Region
 
 #Region "ISAFObject_Find"
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.FindFwdFromStart) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFirst) As Boolean Implements ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 #End Region

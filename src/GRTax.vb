@@ -43,8 +43,8 @@ Public Class GRTax
             ' Both a database null and an empty string count as a missing Code. The message is the
             ' translated field name followed by the translated "must have a value" text.
             If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.sbiLanguageDefault, SAFLanguageEnum.sbiLanguageUser) & _
-                        mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.sbiLanguageDefault, SAFLanguageEnum.sbiLanguageUser)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault) & _
+                        mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault)
                 Return False
             End If
             Return True
@@ -73,13 +73,13 @@ Public Class GRTax
 
         ' The audit entry is written when the audit level is 4, whatever the merge results were.
         ' It is skipped only if the TargetID record no longer exists.
-        If mSAFConnect.GetAudit(0, "REGISTER", SAFType, 0, 4) = 4 Then
+        If mSAFConnect.GetAudit(0, "REGISTER", SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
             Dim eDoc As ISAFObject
             ' SAFType doubles as the table name here. TargetID is converted with CInt before it
             ' goes into the query text.
-            eDoc = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" & CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.sbiRecordSetReadOnly)
+            eDoc = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" & CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
             If Not eDoc.EOF Then
-                mSAFConnect.WriteLog(LogActionEnum.sbiLogActionInsert, SAFType, ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"), SAFType & " Aggregated/Updated", eDoc.Field("code"), 0)
+                mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, SAFType, ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"), SAFType & " Aggregated/Updated", eDoc.Field("code"), 0)
             End If
         End If
 
@@ -470,7 +470,7 @@ Public Class GRTax
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.FindForward) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFirst) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 

@@ -80,13 +80,13 @@ Public Class GRUnit
         ' At audit level 4 a log entry is written for the record named by "TargetID", whether or
         ' not any merge succeeded. It is skipped when that record is not found.
         Select Case mSAFConnect.GetAudit(, "REGISTER", Me.SAFType)
-            Case 4
+            Case SAFTypeLibNET.SAFAuditEnum.SAFAuditFull
                 Dim pSyncRS As SAFTypeLibNET.ISAFObject = _
                     mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & _
                                           CStr(CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"))))
 
                 If Not pSyncRS.EOF Then
-                    mSAFConnect.WriteLog(SAFTypeLibNET.LogActionEnum.SAFLogActionUpdate, _
+                    mSAFConnect.WriteLog(SAFTypeLibNET.LogActionEnum.saLogUpdate, _
                                     Me.SAFType, _
                                     ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"), _
                                     Me.SAFType & " Aggregated/Updated", _
@@ -413,7 +413,7 @@ Public Class GRUnit
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAFFindDirectionSingleRecordForward) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.saFindFirst) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 

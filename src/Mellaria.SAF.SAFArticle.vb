@@ -49,7 +49,7 @@ Public Class GRProject
             ElseIf IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
                 ' The message joins the translated field name and the translated "must have a
                 ' value" text, with nothing between them.
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saNationalLanguage, SAFLanguageEnum.saSystemLanguage) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saNationalLanguage, SAFLanguageEnum.saSystemLanguage)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saLanguageCurrent, SAFLanguageEnum.saLanguageDefault)
                 IsValid = False
             Else
                 IsValid = True
@@ -85,13 +85,13 @@ Public Class GRProject
         If lOk Then
             ' The merge is logged only if every AggrRec call succeeded and auditing is on for this
             ' type.
-            If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, SAFAuditEnum.saAuditon) = SAFAuditEnum.saAuditon Then ' Loghiamo le modifiche
+            If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then ' Loghiamo le modifiche
                 ' CInt makes a non-numeric TargetID throw before the SQL text is built, so only a
                 ' number is placed in the WHERE clause.
-                bbCode = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.saRSReadOnly)
+                bbCode = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.saReadOnly)
                 ' No log entry is written when the target record is not found.
                 If Not bbCode.EOF Then
-                    mSAFConnect.WriteLog(LogActionEnum.saLogModify, Me.SAFType, ParamsValue(params, "TargetID"), "" & Me.SAFType & " Aggregated/Updated", bbCode.Field("code"), 0)
+                    mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.SAFType, ParamsValue(params, "TargetID"), "" & Me.SAFType & " Aggregated/Updated", bbCode.Field("code"), 0)
                 End If
             End If
             AggregateRecords = True
@@ -383,7 +383,7 @@ Public Class GRProject
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFirst) As Boolean Implements ISAFObject.Find
         Find = mData.Find(vFind, direction)
     End Function
 

@@ -23,7 +23,7 @@ Namespace SAFTypeLibNET
         ''' The text for key from SAFTexts.txt (lines key=text, the text taken as it stands), or the
         ''' key itself.
         ''' </summary>
-        Public Function Translate(ByVal key As String, Optional ByVal language As SAFLanguageEnum = SAFLanguageEnum.SAFLangCurrent, Optional ByVal altLanguage As SAFLanguageEnum = SAFLanguageEnum.SAFLangEnglish) As String Implements ISAFApplication.Translate
+        Public Function Translate(ByVal key As String, Optional ByVal language As SAFLanguageEnum = SAFLanguageEnum.saLanguageCurrent, Optional ByVal altLanguage As SAFLanguageEnum = SAFLanguageEnum.saLanguageDefault) As String Implements ISAFApplication.Translate
             If mTexts Is Nothing Then
                 Dim texts As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
                 For Each line In File.ReadAllLines(Path.Combine(Path.GetDirectoryName(GetType(SAFApplication).Assembly.Location), "SAFTexts.txt"))

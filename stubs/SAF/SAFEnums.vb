@@ -168,34 +168,13 @@ Namespace SAFTypeLibNET
     End Enum
 
     Public Enum LogActionEnum
-        ACTION_CODE = 1
-        LogActionSave = 2
-        SAF_LA_UPDATE = 3
-        SAF_LOG_Update = 4
-        SAFEdited = 5
-        SAFLogActionUpdate = 6
-        SAFLogUpdate = 7
-        saLogModify = 8
-        saLogUpdate = 9
-        sbiLogActionInsert = 10
-        sysLOGACTIONUPDATE = 11
-        xALInfo = 12
+        saLogUpdate = 1
     End Enum
 
     Public Enum SAFRecordSetType
-        RS_KEYSET = 1
-        RS_STATIC = 2
-        SAF_RS_Cursor = 3
-        SAFFastRecordSet = 4
-        SAFForwardOnly = 5
-        SAFKeyset = 6
-        SAFReadOnly = 7
-        SAFReadWrite = 8
-        saReadOnly = 9
-        saRSReadOnly = 10
-        sbiRecordSetReadOnly = 11
-        sysADORECORDSET = 12
-        xRSReadOnly = 13
+        saReadOnly = 1
+        SAFKeyset = 2
+        SAFReadWrite = 3
     End Enum
 
     ' bit flags
@@ -216,52 +195,21 @@ Namespace SAFTypeLibNET
         enuSAFSetMessage = 3
     End Enum
 
-    ' every name is the default, 0
+    ' the default, 0
     Public Enum SAFFindDirectionEnum
-        FindDown = 0
-        FindForward = 0
-        FindFwdFromStart = 0
-        FindNext = 0
-        SAF_FD_DEFAULT = 0
-        SAFFindDirectionSingleRecordForward = 0
-        SAFFindFirst = 0
-        SAFFindForward = 0
         saFindFirst = 0
-        sysFINDTOP = 0
-        xFDFirst = 0
     End Enum
 
     ' full audit, the level the business objects compare GetAudit with
     Public Enum SAFAuditEnum
-        saAuditon = 4
         SAFAuditFull = 4
-    End Enum
-
-    Public Enum LogLevel
-        sysLOGLEVELFULL = 4
     End Enum
 
     Public Enum SAFLanguageEnum
         ' the language asked for first
-        ENU = 2
-        SAFLangCurrent = 2
-        SAF_LANG_VB = 2
-        SAF_LN_CURRENT = 2
-        SAF_Language_SERB_LAT = 2
         saLanguageCurrent = 2
-        saNationalLanguage = 2
-        sbiLanguageDefault = 2
-        xELSessionLanguage = 2
         ' the language to fall back on
-        DEFAULT_LANGUAGE = 1
-        SAFLangEnglish = 1
-        SAF_LANG_On = 1
-        SAF_LN_DEFAULT = 1
-        SAF_Language_ENG = 1
         saLanguageDefault = 1
-        saSystemLanguage = 1
-        sbiLanguageUser = 1
-        xELTable = 1
     End Enum
 
 End Namespace

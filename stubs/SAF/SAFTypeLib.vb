@@ -87,7 +87,7 @@ Namespace SAFTypeLibNET
     ''' The application object behind ISAFConnect.Parent.
     ''' </summary>
     Public Interface ISAFApplication
-        Function Translate(ByVal key As String, Optional ByVal language As SAFLanguageEnum = SAFLanguageEnum.SAFLangCurrent, Optional ByVal altLanguage As SAFLanguageEnum = SAFLanguageEnum.SAFLangEnglish) As String
+        Function Translate(ByVal key As String, Optional ByVal language As SAFLanguageEnum = SAFLanguageEnum.saLanguageCurrent, Optional ByVal altLanguage As SAFLanguageEnum = SAFLanguageEnum.saLanguageDefault) As String
         Function InitObject(ByVal source As String, Optional ByVal fields As String = "", Optional ByVal filter As String = "", Optional ByVal order As String = "", Optional ByVal recordSetType As SAFRecordSetType = 0) As ISAFObject
         Function newISAFParams() As SAFParamsTypeLib.ISAFParams
     End Interface
