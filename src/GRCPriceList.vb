@@ -501,8 +501,8 @@ Public Class GRCPriceList
             If IsReference(Value) AndAlso Not TypeOf (Value) Is String Then
                 mData.Field(pIndex) = Value
             Else
-                ' A dotted name such as "A.B" sets saQueryUpdate, then writes "B" on the object held in
-                ' field "A". Only the first dot splits the name, so later dots pass to the
+                ' A dotted name such as "A.B" sets saQueryUpdate, then writes "B" on the object held
+                ' in field "A". Only the first dot splits the name, so later dots pass to the
                 ' sub-object.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                     mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True

@@ -304,7 +304,7 @@ Public Class GRDepartmentCat
 
         Dim s As String = ServFunctions.SAFServFunctions.CheckUniqueFields(mData)
         If s <> "" Then
-            ' On a unique-field clash the pending edit is cancelled, special update is switched
+            ' On a unique-field clash the pending edit is cancelled, buffered update is switched
             ' off, and the message is left on the data object before returning False.
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False

@@ -20,7 +20,7 @@ Public Class GRPriceListRel
 
     ''' <summary>
     ''' This is set through the SAFConnect property. It must be set before Execute or the Attributes
-    ''' insert defaults, since both build params through it.
+    ''' index list, since both build params through it.
     ''' </summary>
     Dim mSAFConnect As ISAFConnect
 
@@ -337,8 +337,8 @@ Public Class GRPriceListRel
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".") > 0 Then
-                ' Member scan is switched on before the member object is read, and it stays on
-                ' afterwards. Nothing here switches it off.
+                ' Updating linked objects is switched on before the member object is read, and it
+                ' stays on afterwards. Nothing here switches it off.
                 mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
                 ' A dotted name splits at its first dot. For example, "GRUNIT.NAME" gives lPos 7,
                 ' member "GRUNIT" and field "NAME". Any later dots pass on to the member.
@@ -430,7 +430,7 @@ Public Class GRPriceListRel
                     Dim pm As ISAFParams
 
                     pm = mSAFConnect.Parent.newISAFParams
-                    ' Insert defaults describe the indexes: a clustered index on IDGRArticle, the
+                    ' The index list describes a clustered index on IDGRArticle, the
                     ' primary key on ID, and index I_GRPriceListRel_IDGRPRICELIST on IDGRPRICELIST
                     ' as its first field.
                     SAFServFunctions.ParamsValue(pm, New String() {"Clustered"}) = "IDGRArticle"

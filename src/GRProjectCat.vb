@@ -422,7 +422,7 @@ Public Class GRProjectCat
                 'Assignement done with the "dot" syntax (in VBScript)
                 mData.Attributes(ISAFObjectAttributeEnum.saQueryUpdate) = True
                 ' Only the first dot splits the path. For example, "FIRST.Name" sets Name on the
-                ' object held in FIRST, and the processing flag is raised on this record first.
+                ' object held in FIRST, and linked objects are set to be updated too.
                 Dim i As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 Dim rsub As ISAFObject
                 rsub = mData.Field(Left(pIndex, i - 1))

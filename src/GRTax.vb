@@ -567,7 +567,7 @@ Public Class GRTax
     End Property
 
     ''' <summary>
-    ''' The index, dependency, error, history, read-only and security-level answers are fixed by
+    ''' The index, dependency, error, transaction, template and class-number answers are fixed by
     ''' this class. Every other attribute comes from the inner object.
     ''' </summary>
     Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes

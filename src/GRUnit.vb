@@ -577,11 +577,9 @@ Public Class GRUnit
                     Return mErrorDescription
 
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.saDoBeginTrans
-                    ' Units are never deleted together with a referencing record.
                     Return False
 
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.saIsTemplate
-                    ' New units cannot be added through this object.
                     Return False
 
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.saObjectClass
