@@ -439,13 +439,7 @@ Public Class GRArticlePriceCat
 			End Select
 		End Get
 		Set(ByVal value As Object)
-			' Same split as the Field setter: non-string references are assigned by reference, and
-			' values are set as values.
-			If IsReference(value) AndAlso Not TypeOf value Is String Then
-				mData.Attributes(index) = value
-			Else
-				mData.Attributes(index) = value
-			End If
+			mData.Attributes(index) = value
 		End Set
 	End Property
 

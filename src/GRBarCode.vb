@@ -458,12 +458,7 @@ Public Class GRBarCode
 			End Select
 		End Get
 		Set(ByVal value As Object)
-			' Reference values use Set semantics, and everything else is set as a value.
-			If IsReference(value) AndAlso Not TypeOf (value) Is String Then
-				mData.Attributes(index) = value
-			Else
-				mData.Attributes(index) = value
-			End If
+			mData.Attributes(index) = value
 		End Set
 	End Property
 

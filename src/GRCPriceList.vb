@@ -614,11 +614,7 @@ Public Class GRCPriceList
             Return mData.Attributes(index)
         End Get
         Set(ByVal Value As Object)
-            If IsReference(Value) AndAlso Not TypeOf (Value) Is String Then
-                mData.Attributes(index) = Value
-            Else
-                mData.Attributes(index) = Value
-            End If
+            mData.Attributes(index) = Value
         End Set
     End Property
 

@@ -565,12 +565,7 @@ Public Class GRDepartment
             End Select
         End Get
         Set(ByVal Value As Object)
-            ' Same reference-versus-value split as the Field setter.
-            If IsReference(Value) AndAlso Not TypeOf Value Is String Then
-                mData.Attributes(index) = Value
-            Else
-                mData.Attributes(index) = Value
-            End If
+            mData.Attributes(index) = Value
         End Set
     End Property
 

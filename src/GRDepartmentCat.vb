@@ -517,13 +517,7 @@ Public Class GRDepartmentCat
     End Get
 
     Set(ByVal Value As Object)
-        ' Strings and plain values are set as values, and other object references are
-        ' assigned directly, the same split as for Field.
-        If IsReference(Value) AndAlso Not (TypeOf Value Is String) Then
-            mData.Attributes(index) = Value
-        Else
-            mData.Attributes(index) = Value
-        End If
+        mData.Attributes(index) = Value
     End Set
     End Property
 

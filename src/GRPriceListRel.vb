@@ -455,11 +455,7 @@ Public Class GRPriceListRel
             End Select
         End Get
         Set(ByVal Value As Object)
-            If IsReference(Value) AndAlso Not TypeOf Value Is String Then
-                mData.Attributes(index) = Value
-            Else
-                mData.Attributes(index) = Value
-            End If
+            mData.Attributes(index) = Value
         End Set
     End Property
 

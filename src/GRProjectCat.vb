@@ -559,13 +559,7 @@ Public Class GRProjectCat
             End Select
         End Get
         Set(ByVal Value As Object)
-            ' Objects other than strings are assigned as references, the same as in the Field
-            ' setter.
-            If IsReference(value) AndAlso Not TypeOf value Is String Then
-                mData.Attributes(index) = Value
-            Else
-                mData.Attributes(index) = Value
-            End If
+            mData.Attributes(index) = Value
         End Set
     End Property
 #End Region

@@ -698,13 +698,7 @@ Public Class GRTax
             End Select
         End Get
         Set(ByVal Value As Object)
-            ' References are passed on by reference and plain values as values,
-            ' following the same rule as the Field setter.
-            If IsReference(Value) AndAlso Not TypeOf Value Is String Then
-                mData.Attributes(index) = Value
-            Else
-                mData.Attributes(index) = Value
-            End If
+            mData.Attributes(index) = Value
         End Set
     End Property
 

@@ -591,13 +591,7 @@ Public Class GRUnit
 
         End Get
         Set(ByVal Value As Object)
-            ' Same split as the Field setter: non-string objects through Attributes, strings and
-            ' value types as values.
-            If IsReference(Value) AndAlso TypeOf Value IsNot String Then
-                mData.Attributes(index) = Value
-            Else
-                mData.Attributes(index) = Value
-            End If
+            mData.Attributes(index) = Value
         End Set
     End Property
 

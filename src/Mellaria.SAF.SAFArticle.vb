@@ -688,13 +688,7 @@ Public Class GRProject
             End Select
         End Get
         Set(ByVal value As Object)
-
-            If IsReference(value) AndAlso Not TypeOf value Is String Then
-                mData.Attributes(index) = value
-            Else
-                mData.Attributes(index) = value
-            End If
-
+            mData.Attributes(index) = value
         End Set
     End Property
 
