@@ -23,7 +23,7 @@ Partial Public Class GRArticle
 
     End Sub
 
-    Private ReadOnly Property ISAFObjectImpl_Valid() As Boolean Implements ISAFObject.IsValid
+    Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             If Not mData.IsValid Then
                 mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription)
@@ -44,7 +44,7 @@ Partial Public Class GRArticle
         End Get
     End Property
 
-    Private Property ISAFObjectImpl_Item(ByVal pIndex As String) As Object Implements ISAFObject.Field
+    Private Property ISAFObject_Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
         Get
             Return mData.Field(pIndex)
         End Get
@@ -82,10 +82,10 @@ If (id <> 0) Then
 	End If
 End If
 Next
-If mSAFConnect.GetAudit(0, "REGISTER", ISAFObjectImpl_SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
-Dim S As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObjectImpl_SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.saReadOnly)
+If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
+Dim S As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.saReadOnly)
 If Not S.EOF Then
-	mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, ISAFObjectImpl_SAFType, ParamsValue(params, "TargetID"), ISAFObjectImpl_SAFType & " Aggregated/Updated", S.Field("code"), 0)
+	mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, ISAFObject_SAFType, ParamsValue(params, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", S.Field("code"), 0)
 End If
 End If
 
@@ -217,7 +217,7 @@ parsError:
 
     End Function
 
-Private Function ISAFObjectImpl_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
+Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
 If params Is Nothing Then
 params = mSAFConnect.Parent.newISAFParams
 If pID <> 0 Then
@@ -1004,23 +1004,23 @@ End Function
         mData.Query = "SELECT * FROM GRARTICLE"
     End Sub
 
-    Private ReadOnly Property ISAFObjectImpl_SAFType() As String Implements ISAFObject.SAFType
+    Private ReadOnly Property ISAFObject_SAFType() As String Implements ISAFObject.SAFType
         Get
             Return "GRArticle"
         End Get
     End Property
 
-    Private Function ISAFObjectImpl_Init() As Boolean Implements ISAFObject.Init
+    Private Function ISAFObject_Init() As Boolean Implements ISAFObject.Init
         Return mData.Init()
     End Function
 
-    Private Function ISAFObjectImpl_AddNew() As Boolean Implements ISAFObject.AddNew
+    Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
         Dim result As Boolean
         result = mData.AddNew
         Return result
     End Function
 
-    Private Function ISAFObjectImpl_Update() As Boolean Implements ISAFObject.Update
+    Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
         If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = GetDXCode(mData, "")
         Else
@@ -1039,7 +1039,7 @@ End Function
         End If
         Dim fields As String = CheckUniqueFields(mData)
         If fields <> "" Then
-            ISAFObjectImpl_CancelUpdate()
+            ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
             mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = fields
             mErrorDescription = fields
@@ -1049,70 +1049,70 @@ End Function
         Return result
     End Function
 
-    Private Function ISAFObjectImpl_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
+    Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
         Return mData.CancelUpdate
     End Function
 
-    Private Function ISAFObjectImpl_Delete() As Boolean Implements ISAFObject.Delete
+    Private Function ISAFObject_Delete() As Boolean Implements ISAFObject.Delete
         OnDelete()
         Return mData.Delete
     End Function
 
-    Private Function ISAFObjectImpl_Move(ByVal off As Integer, Optional ByVal start As Object = Nothing) As Boolean Implements ISAFObject.Move
+    Private Function ISAFObject_Move(ByVal off As Integer, Optional ByVal start As Object = Nothing) As Boolean Implements ISAFObject.Move
         Return mData.Move(off, start)
     End Function
 
-    Private Function ISAFObjectImpl_FirstRec() As Boolean Implements ISAFObject.FirstRec
+    Private Function ISAFObject_FirstRec() As Boolean Implements ISAFObject.FirstRec
         Return mData.FirstRec
     End Function
 
-    Private Function ISAFObjectImpl_LastRec() As Boolean Implements ISAFObject.LastRec
+    Private Function ISAFObject_LastRec() As Boolean Implements ISAFObject.LastRec
         Return mData.LastRec
     End Function
 
-    Private Function ISAFObjectImpl_PrevRec() As Boolean Implements ISAFObject.PrevRec
+    Private Function ISAFObject_PrevRec() As Boolean Implements ISAFObject.PrevRec
         Return mData.PrevRec
     End Function
 
-    Private Function ISAFObjectImpl_NextRec() As Boolean Implements ISAFObject.NextRec
+    Private Function ISAFObject_NextRec() As Boolean Implements ISAFObject.NextRec
         Return mData.NextRec
     End Function
 
-    Private ReadOnly Property ISAFObjectImpl_Count() As Integer Implements ISAFObject.Count
+    Private ReadOnly Property ISAFObject_Count() As Integer Implements ISAFObject.Count
         Get
             Return mData.Count
         End Get
     End Property
 
-    Private Function ISAFObjectImpl_Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements ISAFObject.Requery
+    Private Function ISAFObject_Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements ISAFObject.Requery
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObjectImpl_Find(ByVal VFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFirst) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal VFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFirst) As Boolean Implements ISAFObject.Find
         Return mData.Find(VFind, direction)
     End Function
 
-    Private Function ISAFObjectImpl_ChangeStructure(ByVal newFields As ISAFFields) As Boolean Implements ISAFObject.ChangeStructure
+    Private Function ISAFObject_ChangeStructure(ByVal newFields As ISAFFields) As Boolean Implements ISAFObject.ChangeStructure
         Return mData.ChangeStructure(newFields)
     End Function
 
-    Private ReadOnly Property ISAFObjectImpl_LinkProperty() As ISAFProperty Implements ISAFObject.LinkProperty
+    Private ReadOnly Property ISAFObject_LinkProperty() As ISAFProperty Implements ISAFObject.LinkProperty
         Get
             Return mData.LinkProperty
         End Get
     End Property
 
-    Private Function ISAFObjectImpl_GetRows(Optional ByVal rows As Integer = -1, Optional ByVal start As Object = Nothing, Optional ByVal fields As Object = Nothing, Optional ByVal includeBookmarks As Boolean = True) As Object Implements ISAFObject.GetRows
+    Private Function ISAFObject_GetRows(Optional ByVal rows As Integer = -1, Optional ByVal start As Object = Nothing, Optional ByVal fields As Object = Nothing, Optional ByVal includeBookmarks As Boolean = True) As Object Implements ISAFObject.GetRows
         Return mData.GetRows(rows, start, fields, includeBookmarks)
     End Function
 
-    Private ReadOnly Property ISAFObjectImpl_Fields() As ISAFFields Implements ISAFObject.Fields
+    Private ReadOnly Property ISAFObject_Fields() As ISAFFields Implements ISAFObject.Fields
         Get
             Return mData.Fields
         End Get
     End Property
 
-    Private Property ISAFObjectImpl_Order() As String Implements ISAFObject.Order
+    Private Property ISAFObject_Order() As String Implements ISAFObject.Order
         Get
             Return mData.Order
         End Get
@@ -1121,7 +1121,7 @@ End Function
         End Set
     End Property
 
-    Private Property ISAFObjectImpl_Filter() As String Implements ISAFObject.Filter
+    Private Property ISAFObject_Filter() As String Implements ISAFObject.Filter
         Get
             Return mData.Filter
         End Get
@@ -1130,7 +1130,7 @@ End Function
         End Set
     End Property
 
-    Private Property ISAFObjectImpl_Query() As String Implements ISAFObject.Query
+    Private Property ISAFObject_Query() As String Implements ISAFObject.Query
         Get
             Return mData.Query
         End Get
@@ -1139,19 +1139,19 @@ End Function
         End Set
     End Property
 
-    Private ReadOnly Property ISAFObjectImpl_BOF() As Boolean Implements ISAFObject.BOF
+    Private ReadOnly Property ISAFObject_BOF() As Boolean Implements ISAFObject.BOF
         Get
             Return mData.BOF
         End Get
     End Property
 
-    Private ReadOnly Property ISAFObjectImpl_EOF() As Boolean Implements ISAFObject.EOF
+    Private ReadOnly Property ISAFObject_EOF() As Boolean Implements ISAFObject.EOF
         Get
             Return mData.EOF
         End Get
     End Property
 
-    Private Property ISAFObjectImpl_Bookmark() As Object Implements ISAFObject.Bookmark
+    Private Property ISAFObject_Bookmark() As Object Implements ISAFObject.Bookmark
         Get
             Return mData.Bookmark
         End Get
@@ -1160,7 +1160,7 @@ End Function
         End Set
     End Property
 
-    Private Property ISAFObjectImpl_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
+    Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Select Case index
                 Case ISAFObjectAttributeEnum.saIndexes
@@ -1463,7 +1463,7 @@ End Function
         End Set
     End Property
 
-    Private Property ISAFObjectImpl_Tag() As Object Implements ISAFObject.Tag
+    Private Property ISAFObject_Tag() As Object Implements ISAFObject.Tag
         Get
             Return mData.Tag
         End Get
@@ -1472,7 +1472,7 @@ End Function
         End Set
     End Property
 
-    Private Property ISAFObjectImpl_SAFConnect() As ISAFConnect Implements ISAFObject.SAFConnect
+    Private Property ISAFObject_SAFConnect() As ISAFConnect Implements ISAFObject.SAFConnect
         Get
             Return mSAFConnect
         End Get
@@ -1487,7 +1487,7 @@ End Function
         End Set
     End Property
 
-    Private Property ISAFObjectImpl_Parent() As ISAFObject Implements ISAFObject.Parent
+    Private Property ISAFObject_Parent() As ISAFObject Implements ISAFObject.Parent
         Get
             Return mParent
         End Get

@@ -402,7 +402,7 @@ Public Class GRDepartment
         End Get
     End Property
 
-    Private Property MItem(ByVal pIndex As String) As Object Implements ISAFObject.Field
+    Private Property Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
         Get
             Return mData.Field(pIndex)
         End Get

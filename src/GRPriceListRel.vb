@@ -40,7 +40,7 @@ Public Class GRPriceListRel
     '============================= ISAFObject
     '=========================================================================
 
-    Private Function Execute_ISAFObject(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
+    Private Function Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
         ' A new params object is created only when none is passed. Because params is ByRef, the
         ' caller gets it back. A non-zero pID is written as the ID, and pID is ignored when params
         ' is supplied.

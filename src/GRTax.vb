@@ -28,7 +28,7 @@ Public Class GRTax
     ''' IsValid reports the inner object's error first, then treats a missing current record (EOF)
     ''' as valid, since there is no record to check.
     ''' </summary>
-    Private ReadOnly Property IsValid_ As Boolean Implements ISAFObject.IsValid
+    Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             If Not mData.IsValid Then
                 ' Attributes(saErrorDescription) on this class returns mErrorDescription rather
