@@ -50,15 +50,15 @@ Public Class DRStore
     Private Function AggregateRecords(ByRef params As SAFParamsTypeLib.ISAFParams)
         Dim res = False
         Dim Item As ISAFParams
-        Dim tmpID As Integer
+        Dim sourceID As Integer
         ' Each ID item names a record to merge into the current one. ParamsValue with "" reads the
         ' item's own value.
         For Each Item In ParamsObject(params, "ID")
-            tmpID = ParamsValue(Item, "")
+            sourceID = ParamsValue(Item, "")
             ' An ID of zero converts to False and is skipped.
-            If tmpID Then
+            If sourceID Then
                 ' res becomes True when at least one record merges, even if others fail.
-                If AggrRec(mData, tmpID, params) Then res = True
+                If AggrRec(mData, sourceID, params) Then res = True
             End If
         Next
         ' The audit entry is written only when GetAudit returns 4. It is written whether or not
@@ -68,11 +68,11 @@ Public Class DRStore
             ' A TargetID that does not parse as an integer leaves tmpTargetID at 0. Because it is
             ' an Integer, only digits reach the SQL text.
             Integer.TryParse(CStr(ParamsValue(params, "TargetID")), tmpTargetID)
-            Dim tmpOb As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & tmpTargetID, "", "", "", 1)
+            Dim target As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & tmpTargetID, "", "", "", SAFRecordSetType.saReadOnly)
             ' The log entry needs the target's Code, so no entry is written when no row matches
             ' the ID.
-            If Not tmpOb.EOF Then
-                mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.SAFType, ParamsValue(params, "TargetID"), Me.SAFType & " Aggregated/Updated", tmpOb.Field("code"), 0)
+            If Not target.EOF Then
+                mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.SAFType, ParamsValue(params, "TargetID"), Me.SAFType & " Aggregated/Updated", target.Field("code"), 0)
             End If
         End If
         Return res

@@ -83,9 +83,9 @@ If (id <> 0) Then
 End If
 Next
 If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
-Dim S As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.saReadOnly)
-If Not S.EOF Then
-	mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, ISAFObject_SAFType, ParamsValue(params, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", S.Field("code"), 0)
+Dim target As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.saReadOnly)
+If Not target.EOF Then
+	mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, ISAFObject_SAFType, ParamsValue(params, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", target.Field("code"), 0)
 End If
 End If
 

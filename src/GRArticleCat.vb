@@ -94,16 +94,16 @@ Public Class GRArticleCat
             ' The log entry is written only when this audit lookup returns 4. With any other
             ' result the merge still reports success and nothing is logged.
             If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
-                Dim data As ISAFObject = mSAFConnect.Parent.InitObject( _
+                Dim target As ISAFObject = mSAFConnect.Parent.InitObject( _
                     "SELECT Code FROM " + ISAFObject_SAFType + " WHERE ID=" & _
                     CInt(SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
                 ' Writes the log only if the TargetID record still exists, because its Code is
                 ' needed for the entry.
-                If Not data.EOF Then _
+                If Not target.EOF Then _
                     mSAFConnect.WriteLog( _
                         LogActionEnum.saLogUpdate, ISAFObject_SAFType, _
                         SAFServFunctions.ParamsValue(params, "TargetID"), ISAFObject_SAFType + " Aggregated/Updated", _
-                        data.Field("code"), 0)
+                        target.Field("code"), 0)
             End If
             ' Success does not depend on whether a log entry was written.
             Return True

@@ -56,11 +56,11 @@ Public Class GRBarCode
 	Private Function AggregateRecords(ByRef params As ISAFParams)
 		Dim AggRes As Boolean = True
 		Dim Param As ISAFParams
-		Dim TargetID As Integer
+		Dim sourceID As Integer
 		For Each Param In ParamsObject(params, "ID")
-			TargetID = ParamsValue(Param, "")
-			If TargetID <> 0 Then
-				If Not AggrRec(mData, TargetID, params) Then
+			sourceID = ParamsValue(Param, "")
+			If sourceID <> 0 Then
+				If Not AggrRec(mData, sourceID, params) Then
 					AggRes = False
 				End If
 			End If
@@ -70,10 +70,10 @@ Public Class GRBarCode
 			If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
 				' CInt forces TargetID to a number before it goes into the SQL text, so a
 				' non-numeric value throws instead of changing the query.
-				Dim work As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.saReadOnly)
+				Dim target As ISAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.saReadOnly)
 				' A missing target record skips the log, but the merge still reports True.
-				If Not work.EOF Then
-					mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.SAFType, CType(ParamsValue(params, "TargetID"), Integer), Me.SAFType & " Aggregated/Updated", CType(work.Field("code"), String), 0)
+				If Not target.EOF Then
+					mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.SAFType, CType(ParamsValue(params, "TargetID"), Integer), Me.SAFType & " Aggregated/Updated", CType(target.Field("code"), String), 0)
 				End If
 			End If
 			Return True

@@ -91,17 +91,17 @@ Public Class GRCPriceList
     Private Function AggregateRecords(ByRef params As ISAFParams) As Object
 
         Dim res As Boolean = True
-        Dim IDTarget As Integer
+        Dim sourceID As Integer
         Dim myParams As ISAFParams
-        Dim i As ISAFObject
+        Dim target As ISAFObject
 
         For Each myParams In SAFServFunctions.ParamsObject(params, "ID")
-            IDTarget = SAFServFunctions.ParamsValue(myParams, "")
+            sourceID = SAFServFunctions.ParamsValue(myParams, "")
             ' Zero IDs are skipped.
-            If IDTarget <> 0 Then
+            If sourceID <> 0 Then
                 ' AggrRec is written before AndAlso so that every ID is still attempted after an
                 ' earlier failure.
-                res = SAFServFunctions.AggrRec(mData, IDTarget, params) AndAlso res
+                res = SAFServFunctions.AggrRec(mData, sourceID, params) AndAlso res
             End If
         Next myParams
 
@@ -110,9 +110,9 @@ Public Class GRCPriceList
             ' type is 4. It records the target's Code, and nothing is logged if that record is not
             ' found.
             If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
-                i = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CInt(SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
-                If Not i.EOF Then
-                    mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, ISAFObject_SAFType, CInt(SAFServFunctions.ParamsValue(params, "TargetID")), ISAFObject_SAFType & " Aggregated/Updated", i.Field("code"), 0)
+                target = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CInt(SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
+                If Not target.EOF Then
+                    mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, ISAFObject_SAFType, CInt(SAFServFunctions.ParamsValue(params, "TargetID")), ISAFObject_SAFType & " Aggregated/Updated", target.Field("code"), 0)
                 End If
             End If
             Return True

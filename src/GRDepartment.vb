@@ -59,15 +59,15 @@ Public Class GRDepartment
     ''' only if every merge succeeded and the audit level for this type is full.
     ''' </summary>
     Private Function AggregateRecords(ByRef params As ISAFParams)
-        Dim aux As Integer, rs As ISAFObject
+        Dim sourceID As Integer, target As ISAFObject
         Dim bAggregated As Boolean = True
         For Each pi As ISAFParams In SAFServFunctions.ParamsObject(params, "ID")
-            aux = SAFServFunctions.ParamsValue(pi)
+            sourceID = SAFServFunctions.ParamsValue(pi)
             ' A zero ID counts as False and is skipped. Any nonzero value is merged.
-            If aux Then
+            If sourceID Then
                 ' And, not AndAlso, so the remaining IDs are still merged after one fails. The
                 ' result is still False if any merge failed.
-                bAggregated = bAggregated And SAFServFunctions.AggrRec(mData, aux, params)
+                bAggregated = bAggregated And SAFServFunctions.AggrRec(mData, sourceID, params)
             End If
         Next
         If (bAggregated) Then
@@ -75,13 +75,13 @@ Public Class GRDepartment
                 ' TargetID goes through CInt before it is joined into the SQL text, so a
                 ' non-numeric TargetID throws here instead of reaching the query. SAFType doubles
                 ' as the table name.
-                rs = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" _
+                target = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" _
                                                 & CInt(SAFServFunctions.ParamsValue(params, "TargetID")))
                 ' No log entry is written when the target record is missing, but the method still
                 ' returns True.
-                If Not rs.EOF Then
+                If Not target.EOF Then
                     mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, SAFType, SAFServFunctions.ParamsValue(params, "TargetID"),
-                               SAFType & " Aggregated/Updated", rs.Field("code"))
+                               SAFType & " Aggregated/Updated", target.Field("code"))
                 End If
             End If
             Return True

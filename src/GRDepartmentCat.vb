@@ -95,26 +95,26 @@ Public Class GRDepartmentCat
     ''' succeeded and the audit level is full. Its code is read from the row given by TargetID.
     ''' </summary>
     Private Function AggregateRecords(ByRef params As ISAFParams)
-        Dim pID As Integer
+        Dim sourceID As Integer
         Dim cOK As Boolean = True
         Dim childParams As ISAFParams
-        Dim objSAFObject As ISAFObject
+        Dim target As ISAFObject
 
         For Each childParams In ServFunctions.SAFServFunctions.ParamsObject(params, "ID")
-            pID = CInt(ServFunctions.SAFServFunctions.ParamsValue(childParams, ""))
+            sourceID = CInt(ServFunctions.SAFServFunctions.ParamsValue(childParams, ""))
 
             ' An entry that converts to 0 is skipped and does not count as a failure.
-            If pID <> 0 Then
-                If Not ServFunctions.SAFServFunctions.AggrRec(mData, pID, params) Then cOK = False
+            If sourceID <> 0 Then
+                If Not ServFunctions.SAFServFunctions.AggrRec(mData, sourceID, params) Then cOK = False
             End If
         Next
 
         If cOK = True Then
             If mSAFConnect.GetAudit(0, "REGISTER", SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
-                objSAFObject = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" & CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
+                target = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" & CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
                 ' If TargetID matches no row, nothing is logged, but the result is still True.
-                If Not objSAFObject.EOF Then
-                    mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, SAFType, CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), SAFType & " Aggregated/Updated", CStr(objSAFObject.field("code")))
+                If Not target.EOF Then
+                    mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, SAFType, CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), SAFType & " Aggregated/Updated", CStr(target.field("code")))
                 End If
             End If
             AggregateRecords = True

@@ -104,10 +104,10 @@ Partial Public Class GRPriceList
         ' REGISTER is 4. It names TargetID and the Code read back for it.
         If bSuccess Then
             If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType) = SAFAuditEnum.SAFAuditFull Then
-                Dim oData As ISAFObject
-                oData = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CInt(Mellaria.SAF.ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
-                If Not (oData.EOF) Then
-                    mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.SAFType, Mellaria.SAF.ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"), Me.SAFType & " Aggregated/Updated", CType(oData.Field("code"), String), 0)
+                Dim target As ISAFObject
+                target = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CInt(Mellaria.SAF.ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
+                If Not (target.EOF) Then
+                    mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.SAFType, Mellaria.SAF.ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"), Me.SAFType & " Aggregated/Updated", CType(target.Field("code"), String), 0)
                 End If
             End If
             Return True

@@ -61,16 +61,16 @@ Public Class GRProjectCat
 #End Region
     Private Function AggregateRecords(ByRef params As ISAFParams)
 
-        Dim targetID As Integer
-        Dim alog As ISAFObject
+        Dim sourceID As Integer
+        Dim target As ISAFObject
         Dim returnValue As Boolean = True
         Dim oParam As ISAFParams
         ' Each ID entry is merged on its own. A zero ID is skipped, and one failed merge does not
         ' stop the rest but makes the whole call return False.
         For Each oParam In SAFServFunctions.ParamsObject(params, "ID")
-            targetID = SAFServFunctions.ParamsValue(oParam, "")
-            If targetID Then
-                If Not SAFServFunctions.AggrRec(mData, targetID, params) Then
+            sourceID = SAFServFunctions.ParamsValue(oParam, "")
+            If sourceID Then
+                If Not SAFServFunctions.AggrRec(mData, sourceID, params) Then
                     returnValue = False
                 End If
             End If
@@ -81,8 +81,8 @@ Public Class GRProjectCat
         ' the merged IDs.
         If returnValue Then
             If mSAFConnect.GetAudit(0, "REGISTER", Me.ISAFObject_SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
-                alog = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.ISAFObject_SAFType & " WHERE ID=" & CInt(SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
-                If Not alog.EOF Then mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.ISAFObject_SAFType, SAFServFunctions.ParamsValue(params, "TargetID"), Me.ISAFObject_SAFType & " Aggregated/Updated", alog.Field("code"), 0)
+                target = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.ISAFObject_SAFType & " WHERE ID=" & CInt(SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
+                If Not target.EOF Then mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.ISAFObject_SAFType, SAFServFunctions.ParamsValue(params, "TargetID"), Me.ISAFObject_SAFType & " Aggregated/Updated", target.Field("code"), 0)
             End If
             AggregateRecords = True
         Else

@@ -74,12 +74,12 @@ Public Class GRTax
         ' The audit entry is written when the audit level is 4, whatever the merge results were.
         ' It is skipped only if the TargetID record no longer exists.
         If mSAFConnect.GetAudit(0, "REGISTER", SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then
-            Dim eDoc As ISAFObject
+            Dim target As ISAFObject
             ' SAFType doubles as the table name here. TargetID is converted with CInt before it
             ' goes into the query text.
-            eDoc = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" & CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
-            If Not eDoc.EOF Then
-                mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, SAFType, ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"), SAFType & " Aggregated/Updated", eDoc.Field("code"), 0)
+            target = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" & CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID")), "", "", "", SAFRecordSetType.saReadOnly)
+            If Not target.EOF Then
+                mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, SAFType, ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"), SAFType & " Aggregated/Updated", target.Field("code"), 0)
             End If
         End If
 

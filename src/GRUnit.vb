@@ -62,18 +62,18 @@ Public Class GRUnit
 #Region "AggregateRecords"
     Private Function AggregateRecords(ByRef params As SAFParamsTypeLib.ISAFParams) As Object
         Dim result As Object = False
-        Dim pTargetID As Integer
+        Dim sourceID As Integer
 
         ' Each entry under "ID" carries one record ID to merge. An empty list leaves the result
         ' False.
         For Each pParams As SAFParamsTypeLib.ISAFParams In _
           ServFunctions.SAFServFunctions.ParamsObject(params, "ID")
 
-            pTargetID = ServFunctions.SAFServFunctions.ParamsValue(pParams, "")
+            sourceID = ServFunctions.SAFServFunctions.ParamsValue(pParams, "")
 
             ' A zero ID is skipped. The result becomes True if at least one merge succeeds.
-            If (pTargetID <> 0) Then
-                If ServFunctions.SAFServFunctions.AggrRec(mData, pTargetID, params) Then result = True
+            If (sourceID <> 0) Then
+                If ServFunctions.SAFServFunctions.AggrRec(mData, sourceID, params) Then result = True
             End If
         Next
 
@@ -81,16 +81,16 @@ Public Class GRUnit
         ' not any merge succeeded. It is skipped when that record is not found.
         Select Case mSAFConnect.GetAudit(, "REGISTER", Me.SAFType)
             Case SAFTypeLibNET.SAFAuditEnum.SAFAuditFull
-                Dim pSyncRS As SAFTypeLibNET.ISAFObject = _
+                Dim target As SAFTypeLibNET.ISAFObject = _
                     mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & _
                                           CStr(CInt(ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"))))
 
-                If Not pSyncRS.EOF Then
+                If Not target.EOF Then
                     mSAFConnect.WriteLog(SAFTypeLibNET.LogActionEnum.saLogUpdate, _
                                     Me.SAFType, _
                                     ServFunctions.SAFServFunctions.ParamsValue(params, "TargetID"), _
                                     Me.SAFType & " Aggregated/Updated", _
-                                    pSyncRS.Field("code"))
+                                    target.Field("code"))
                 End If
         End Select
 

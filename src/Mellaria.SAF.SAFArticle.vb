@@ -71,7 +71,7 @@ Public Class GRProject
         Dim lOk As Boolean = True
         Dim lId As Int32
         Dim SAFParams As ISAFParams
-        Dim bbCode As ISAFObject
+        Dim target As ISAFObject
 
         For Each SAFParams In ParamsObject(params, "ID")
             lId = ParamsValue(SAFParams, "")
@@ -88,10 +88,10 @@ Public Class GRProject
             If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, SAFAuditEnum.SAFAuditFull) = SAFAuditEnum.SAFAuditFull Then ' Loghiamo le modifiche
                 ' CInt makes a non-numeric TargetID throw before the SQL text is built, so only a
                 ' number is placed in the WHERE clause.
-                bbCode = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.saReadOnly)
+                target = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & " WHERE ID=" & CStr(CInt(ParamsValue(params, "TargetID"))), "", "", "", SAFRecordSetType.saReadOnly)
                 ' No log entry is written when the target record is not found.
-                If Not bbCode.EOF Then
-                    mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.SAFType, ParamsValue(params, "TargetID"), "" & Me.SAFType & " Aggregated/Updated", bbCode.Field("code"), 0)
+                If Not target.EOF Then
+                    mSAFConnect.WriteLog(LogActionEnum.saLogUpdate, Me.SAFType, ParamsValue(params, "TargetID"), Me.SAFType & " Aggregated/Updated", target.Field("code"), 0)
                 End If
             End If
             AggregateRecords = True
