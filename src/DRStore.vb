@@ -244,8 +244,7 @@ Public Class DRStore
     End Function
 
     Private Function ISAFObject_AddNew() As Boolean Implements SAFTypeLibNET.ISAFObject.AddNew
-        Dim res = mData.AddNew()
-        Return res
+        Return mData.AddNew()
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements SAFTypeLibNET.ISAFObject.Update
@@ -283,8 +282,7 @@ Public Class DRStore
             mErrorDescription = tmpStr
             Return False
         End If
-        Dim res = mData.Update()
-        Return res
+        Return mData.Update()
     End Function
 
     Private Function ISAFObject_CancelUpdate() As Boolean Implements SAFTypeLibNET.ISAFObject.CancelUpdate

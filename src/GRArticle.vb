@@ -1015,9 +1015,7 @@ End Function
     End Function
 
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim result As Boolean
-        result = mData.AddNew
-        Return result
+        Return mData.AddNew
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
@@ -1028,8 +1026,6 @@ End Function
                 mData.Field("DXCode") = mData.Field("Code")
             End If
         End If
-
-        Dim result As Boolean
 
         mData.Field("TS") = Now()
         mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
@@ -1045,8 +1041,7 @@ End Function
             mErrorDescription = fields
             Return False
         End If
-        result = mData.Update
-        Return result
+        Return mData.Update
     End Function
 
     Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate

@@ -321,9 +321,7 @@ Public Class GRArticleCat
     End Function 'Init
 
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim res As Boolean = mData.AddNew()
-
-        Return res
+        Return mData.AddNew()
     End Function 'AddNew
 
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
@@ -355,9 +353,7 @@ Public Class GRArticleCat
             Return False
         End If
 
-        Dim res As Boolean = mData.Update()
-
-        Return res
+        Return mData.Update()
     End Function 'Update
 
     Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate

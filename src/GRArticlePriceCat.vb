@@ -224,14 +224,10 @@ Public Class GRArticlePriceCat
 	End Function
 
 	Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-		Dim l_Result As Boolean
-
-		l_Result = mData.AddNew
-		Return l_Result
+		Return mData.AddNew
 	End Function
 
 	Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
-		Dim l_Result As Boolean
 		Dim rs As String
 
 		' An empty DXCode is generated. A filled one is overwritten with Code only when the user
@@ -259,9 +255,7 @@ Public Class GRArticlePriceCat
 			Return False
 		End If
 
-		l_Result = mData.Update
-
-		Return l_Result
+		Return mData.Update
 	End Function
 
 	Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate

@@ -266,8 +266,7 @@ Public Class GRBarCode
 			mErrorDescription = mErrMsg
 			Return False
 		End If
-		Dim mOK As Boolean = mData.Update
-		Return mOK
+		Return mData.Update
 	End Function
 
 	Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate

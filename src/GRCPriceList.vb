@@ -389,8 +389,7 @@ Public Class GRCPriceList
     End Function
 
     Private Function ISAFObject_AddNew() As Boolean Implements SAFTypeLibNET.ISAFObject.AddNew
-        Dim res As Boolean = mData.AddNew()
-        Return res
+        Return mData.AddNew()
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements SAFTypeLibNET.ISAFObject.Update

@@ -294,8 +294,7 @@ Public Class GRDepartment
     End Function
 
     Private Function AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim res As Boolean = mData.AddNew()
-        Return res
+        Return mData.AddNew()
 
     End Function
 
@@ -335,8 +334,7 @@ Public Class GRDepartment
             mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
             Return False
         End If
-        Dim res As Boolean = mData.Update()
-        Return res
+        Return mData.Update()
 
     End Function
 

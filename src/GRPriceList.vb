@@ -451,14 +451,10 @@ Partial Public Class GRPriceList
     End Function
 
     Private Function AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim bOK As Boolean
-        bOK = mData.AddNew
-        Return bOK
+        Return mData.AddNew
     End Function
 
     Private Function Update() As Boolean Implements ISAFObject.Update
-        Dim bOK As Boolean
-
         ' An empty DXCode gets a generated one. A filled one is overwritten with Code only when
         ' the user option UpdateRegisterXML is on.
         If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
@@ -482,8 +478,7 @@ Partial Public Class GRPriceList
             mErrorDescription = strMsg
             Return False
         End If
-        bOK = mData.Update
-        Return bOK
+        Return mData.Update
     End Function
 
     Private Function CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate

@@ -48,7 +48,6 @@ Public Class GRPriceListRel
             params = mSAFConnect.Parent.newISAFParams
             If Not pID = 0 Then SAFServFunctions.ParamsValue(params, New String() {"ID", "1"}) = pID
         End If
-        Dim test As String = name
         Return mData.Execute(name, params)
     End Function
 
@@ -237,21 +236,11 @@ Public Class GRPriceListRel
     End Function
 
     Private Function AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim ok As Boolean
-
-        ok = mData.AddNew()
-
-
-        Return ok
+        Return mData.AddNew()
     End Function
 
     Private Function Update() As Boolean Implements ISAFObject.Update
-        Dim ok As Boolean
-
-        ok = mData.Update()
-
-
-        Return ok
+        Return mData.Update()
     End Function
 
     Private Function CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate

@@ -280,10 +280,7 @@ Public Class GRProjectCat
     ''' No defaults are set for a new record. Code, DXCode and TS are handled in Update and IsValid.
     ''' </summary>
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim result As Boolean
-
-        result = mData.AddNew()
-        Return result
+        Return mData.AddNew()
     End Function
 #End Region
 

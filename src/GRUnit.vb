@@ -324,9 +324,7 @@ Public Class GRUnit
     End Function
 
     Private Function ISAFObject_AddNew() As Boolean Implements SAFTypeLibNET.ISAFObject.AddNew
-        Dim result As Boolean
-        result = mData.AddNew
-        Return result
+        Return mData.AddNew
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements SAFTypeLibNET.ISAFObject.Update
