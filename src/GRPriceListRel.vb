@@ -332,7 +332,7 @@ Public Class GRPriceListRel
                 ' A dotted name splits at its first dot. For example, "GRUNIT.NAME" gives lPos 7,
                 ' member "GRUNIT" and field "NAME". Any later dots pass on to the member.
                 Dim lPos As Integer = InStr(1, pIndex, ".")
-                Dim object1 As ISAFObject = CType(mData.Field(Left(pIndex, lPos - 1)), ISAFObject)
+                Dim object1 As ISAFObject = mData.Field(Left(pIndex, lPos - 1))
                 object1.Field(Mid(pIndex, lPos + 1)) = Value
             Else
                 mData.Field(pIndex) = Value

@@ -110,7 +110,7 @@ Public Class GRProject
             params = mSAFConnect.Parent.newISAFParams()
             ' The Integer is tested as a Boolean, so any nonzero value, negative included, counts
             ' as set.
-            If pID Then ParamsValue(params, "ID", "1") = CInt(pID)
+            If pID Then ParamsValue(params, "ID", "1") = pID
         End If
 
         Select Case name
@@ -335,7 +335,7 @@ Public Class GRProject
             ' On a duplicate the whole pending edit is discarded, including the values set above.
             ' Buffered update is switched off, and the message is left on the inner object's error
             ' attribute before returning False without writing.
-            CType(Me, ISAFObject).CancelUpdate()
+            CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.saBufferUpdate) = False
             mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription) = ErrMsg
             mErrorDescription = ErrMsg
