@@ -8,7 +8,7 @@ Imports Mellaria.SAF.ServFunctions
 
 ''' <summary>
 ''' COM-visible price list relation record. It defines its fields and links, then forwards data
-''' operations to a shared engine object.
+''' operations to its inner engine object.
 ''' </summary>
 <ClassInterface(ClassInterfaceType.None)> _
 <ProgId("GRPriceListRel_NET.GRPriceListRel")> _

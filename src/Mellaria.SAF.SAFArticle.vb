@@ -676,8 +676,7 @@ Public Class GRProject
                 Case ISAFObjectAttributeEnum.saErrorDescription
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.saDoBeginTrans
-                    ' Returning False means no transaction is requested for this object. The
-                    ' existing comment says True would request security beginTrans mode.
+                    ' Returning False means no transaction is requested for this object.
                     Return False   ' TRUE for security beginTrans Mode
                 Case ISAFObjectAttributeEnum.saIsTemplate
                     Return False
